@@ -134,7 +134,7 @@ Public Class Admin_editview
         Dim oIS As iSystemClass = HowToUsingMelranor.iSystemClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
         oIS.SetLogXmlSchema = ConfigurationSettings.AppSettings("logxsd")
         oIS.SetLogXmlDocument = ConfigurationSettings.AppSettings("logxml")
-        If (sdc.AddArticle_Record(addInfo, sh, melranor.article.twotipclass.DoArticleType.NewsArticle)) Then
+        If (sdc.AddArticle_Record(addInfo, sh, melranor.article.twotipclass.DoArticleType.EditNews)) Then
             oIS.Log_Add_cache("文章编辑", Session("trueName"), txttitle.Text + "（栏目：" + typeid.SelectedItem.Text + "）", Request.UserHostAddress)
             oIS.SetLogXmlDocument = ConfigurationSettings.AppSettings("eventxml")
             oIS.Log_Add_cache("文章编辑", Session("trueName"), txttitle.Text + "（栏目：" + typeid.SelectedItem.Text + "）", Request.UserHostAddress)

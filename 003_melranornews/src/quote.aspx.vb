@@ -43,7 +43,7 @@ Public Class quote
         Dim myobj As iStringClass = HowToUsingMelranor.iStringClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
         Dim xmlfilepath As String = ConfigurationSettings.AppSettings("CodeXml")
         Dim xsdfilepath As String = ConfigurationSettings.AppSettings("CodeXsd")
-        Dim selectcodestring As String
+        Dim selectcodestring As ProgramCodeInfo
         Dim iXmlCode As iXmlCodeClass = melranor.article.twotipclass.HowToUsingMelranor.iXmlCodeClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
 
         iXmlCode.SetCodeXmlDocumentFile = xmlfilepath

@@ -6,8 +6,6 @@ namespace melranor.article.twotipclass
 	using System.Web.UI.WebControls;
 	using System.Web;
 	using System.Web.SessionState;
-	using melranor.article.SQLDatabase;
-	using melranor.article.TempClass;
 	using melranor.article.Components;
 	using melranor.article.twotipclass;
 	/// <summary>

@@ -275,7 +275,7 @@ namespace melranor.article.twotipclass
 			bool _isdoADoOK = false;
 			OleDbConnection OleDbConn = new OleDbConnection(_dbconnstring);
 			OleDbConn.Open();
-			if (_doaction == DoArticleType.Add)
+			if (_doaction == DoArticleType.AddNews)
 			{
 				InsertDataDo(_insertintostring,OleDbConn);
 			}

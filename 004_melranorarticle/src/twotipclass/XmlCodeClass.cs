@@ -69,11 +69,11 @@ namespace melranor.article.twotipclass
 			}
 			else
 			{
-				_tempreturn.LanguageID = Convert.ToInt32(_tempselecttableview.Table.Rows[_tempindex]["LanguageID"]);
-				_tempreturn.LanguageName = Convert.ToString(_tempselecttableview.Table.Rows[_tempindex]["LanguageName"]);
-				_tempreturn.LanguageKeyWord = Convert.ToString(_tempselecttableview.Table.Rows[_tempindex]["LanguageKeyWord"]);
-				_tempreturn.LanguagePropertiesWord = Convert.ToString(_tempselecttableview.Table.Rows[_tempindex]["LanguagePropertiesWord"]);
-				_tempreturn.LanguageContent = Convert.ToString(_tempselecttableview.Table.Rows[_tempindex]["LanguageContent"]);
+				_tempreturn.LanguageID = Convert.ToInt32(_tempselecttableview[_tempindex]["LanguageID"]);
+				_tempreturn.LanguageName = Convert.ToString(_tempselecttableview[_tempindex]["LanguageName"]);
+				_tempreturn.LanguageKeyWord = Convert.ToString(_tempselecttableview[_tempindex]["LanguageKeyWord"]);
+				_tempreturn.LanguagePropertiesWord = Convert.ToString(_tempselecttableview[_tempindex]["LanguagePropertiesWord"]);
+				_tempreturn.LanguageContent = Convert.ToString(_tempselecttableview[_tempindex]["LanguageContent"]);
 			}
 			return _tempreturn;
 		}
