@@ -103,14 +103,39 @@ Public Class Browser
     ''' <summary>Posts the last page's form back: its hidden fields, then the given fields.</summary>
     Public Function PostBack(ByVal fields As Dictionary(Of String, String)) As String
         Dim body As New StringBuilder()
-        For Each m As Match In Regex.Matches(Html, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
-            If Not fields.ContainsKey(m.Groups(1).Value) Then body.Append(m.Groups(1).Value & "=" & Uri.EscapeDataString(WebUtility.HtmlDecode(m.Groups(2).Value)) & "&")
-        Next
-        For Each field As KeyValuePair(Of String, String) In fields
+        For Each field As KeyValuePair(Of String, String) In FormFields(fields)
             body.Append(Uri.EscapeDataString(field.Key) & "=" & Uri.EscapeDataString(field.Value) & "&")
         Next
-        Dim action As String = WebUtility.HtmlDecode(Regex.Match(Html, "<form [^>]*action=""([^""]*)""").Groups(1).Value)
-        Return Send(New Uri(New Uri(LastUrl), action).ToString(), Encoding.UTF8.GetBytes(body.ToString()), "application/x-www-form-urlencoded")
+        Return Send(FormAction(), Encoding.UTF8.GetBytes(body.ToString()), "application/x-www-form-urlencoded")
+    End Function
+
+    ''' <summary>Posts the last page's form back as multipart/form-data with one file.</summary>
+    Public Function PostBackFile(ByVal fields As Dictionary(Of String, String), ByVal fileField As String, ByVal fileName As String, ByVal content As Byte()) As String
+        Dim boundary As String = "----melranor" & Guid.NewGuid().ToString("N")
+        Dim body As New MemoryStream()
+        Dim part As Action(Of String) = Sub(text) body.Write(Encoding.UTF8.GetBytes(text), 0, Encoding.UTF8.GetByteCount(text))
+        For Each field As KeyValuePair(Of String, String) In FormFields(fields)
+            part("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & field.Key & """" & vbCrLf & vbCrLf & field.Value & vbCrLf)
+        Next
+        part("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & fileField & """; filename=""" & fileName & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
+        body.Write(content, 0, content.Length)
+        part(vbCrLf & "--" & boundary & "--" & vbCrLf)
+        Return Send(FormAction(), body.ToArray(), "multipart/form-data; boundary=" & boundary)
+    End Function
+
+    Private Function FormFields(ByVal fields As Dictionary(Of String, String)) As Dictionary(Of String, String)
+        Dim all As New Dictionary(Of String, String)
+        For Each m As Match In Regex.Matches(Html, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
+            all(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
+        Next
+        For Each field As KeyValuePair(Of String, String) In fields
+            all(field.Key) = field.Value
+        Next
+        Return all
+    End Function
+
+    Private Function FormAction() As String
+        Return New Uri(New Uri(LastUrl), WebUtility.HtmlDecode(Regex.Match(Html, "<form [^>]*action=""([^""]*)""").Groups(1).Value)).ToString()
     End Function
 
     Public Function Send(ByVal url As String, ByVal body As Byte(), Optional ByVal contentType As String = Nothing) As String
@@ -118,6 +143,7 @@ Public Class Browser
         request.CookieContainer = Cookies
         request.Timeout = 120000
         request.AllowAutoRedirect = False
+        request.UserAgent = "Mozilla/5.0 (X11; Linux x86_64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/120.0 Safari/537.36"
         If body IsNot Nothing Then
             request.Method = "POST"
             request.ContentType = contentType

@@ -12,7 +12,7 @@ namespace solmetia.Tests
 			reg.UserName = name;
 			reg.UserPassWord = password;
 			reg.Quesion = "q";
-			reg.Answer = "a";
+			reg.Answer = "答案";
 			reg.UserEmail = "m@localhost";
 			reg.UserClass = "学生";
 			return reg;

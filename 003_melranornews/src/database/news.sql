@@ -22,7 +22,7 @@ CREATE TABLE UserClass (UserClassId INTEGER PRIMARY KEY AUTOINCREMENT, UserClass
 CREATE TABLE Address (ip1 INTEGER, ip2 INTEGER, country TEXT, city TEXT);
 
 INSERT INTO websystem VALUES ('Copyright melranor news', 'melranor 新闻系统', '欢迎光临', 'http://127.0.0.1:8080/', 0,
-  'webmaster@localhost', 1, '127.0.0.1', '2004-01-01', '', 1, 0, '127.0.0.0', '127.0.0.255');
+  'webmaster@localhost', 1, '127.0.0.1', '2004-01-01', '', 0, 0, '127.0.0.0', '127.0.0.255');
 INSERT INTO counters (id, datee) VALUES (1, '2000-01-01');
 INSERT INTO UserGroup (UserGroupId, UserGroup, Html_Level, Upload_Level, ShengHe_Level, MonthePlan_level) VALUES (1, '普通用户', 0, 1, 0, 0);
 INSERT INTO UserGroup (UserGroupId, UserGroup, Html_Level, Upload_Level, ShengHe_Level, MonthePlan_level) VALUES (5, '校内一般用户', 1, 1, 1, 1);

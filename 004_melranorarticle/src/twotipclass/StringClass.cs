@@ -45,11 +45,7 @@ namespace melranor.article.twotipclass
         }
         public byte[] convert2bytearray(string strinput)
         {
-            char[] _char_screat=strinput.ToCharArray();
-            byte[] _byteScreatKey = new byte[_char_screat.Length];
-            for(int i=0;i<(_byteScreatKey.Length);i++)
-                _byteScreatKey[i]=System.Convert.ToByte(_char_screat[i]);
-			return _byteScreatKey;
+            return Encoding.UTF8.GetBytes(strinput);
         }
 
         /// <summary>

@@ -1,0 +1,130 @@
+Imports System.Diagnostics
+Imports System.Drawing
+Imports System.Net
+Imports System.Text.RegularExpressions
+
+Public Class FormTests
+    Implements IClassFixture(Of SiteHost)
+
+    Private ReadOnly site As SiteHost
+
+    Public Sub New(ByVal site As SiteHost)
+        Me.site = site
+    End Sub
+
+    Private Shared Function Value(ByVal html As String, ByVal id As String) As String
+        Return WebUtility.HtmlDecode(Regex.Match(html, "id=""" & id & """[^>]*value=""([^""]*)""").Groups(1).Value)
+    End Function
+
+    Private Function Register(ByVal b As Browser, ByVal name As String) As String
+        b.Get(site.Url("user_reg.aspx"))
+        Return b.PostBack(New Dictionary(Of String, String) From {
+            {"UsersName", name}, {"UsersPwd", "pass123"}, {"ConfirmPwd", "pass123"}, {"passwordquestion", "问"},
+            {"questionanswer", "答"}, {"UsersEmail", name & "@localhost"}, {"DropDownList_userognization", "学生"}, {"btnReg", "注册"}})
+    End Function
+
+    Private Function LogIn(ByVal b As Browser, ByVal name As String, ByVal password As String) As String
+        b.Get(site.Url("userlogin.aspx"))
+        Return b.PostBack(New Dictionary(Of String, String) From {{"username", name}, {"password", password}, {"login_button", "登录"}})
+    End Function
+
+    <Fact>
+    Public Sub Register_AddsAMemberOnceAndWiresItsValidators()
+        Dim b As New Browser()
+        Dim form As String = b.Get(site.Url("user_reg.aspx"))
+        Assert.Matches("(?s)id=""username_val"".*controltovalidate.*UsersName", form)
+        Assert.Contains("WebResource.axd", form)
+        Assert.Contains("注册成功", Register(b, "newreader"))
+        Assert.Equal("newreader|学生|普通用户", site.Sql("SELECT UserName,UserClass,UserGroup FROM UserDB WHERE UserName='newreader'"))
+        Assert.Contains("此帐号已经存在", Register(New Browser(), "newreader"))
+    End Sub
+
+    <Fact>
+    Public Sub LogIn_SetsTheUserInfoCookieOrShowsTheError()
+        Register(New Browser(), "loginreader")
+        Dim b As New Browser()
+        LogIn(b, "loginreader", "wrong")
+        Assert.Contains("请检查您的帐号和密码是否正确", b.Html)
+        Assert.Contains("登录成功", LogIn(b, "loginreader", "pass123"))
+        Dim raw As String = b.Cookies.GetCookies(New Uri(site.Url("")))("UserInfo").Value
+        Dim info As String = System.Text.Encoding.UTF8.GetString(System.Text.Encoding.GetEncoding(28591).GetBytes(raw))
+        Assert.Contains("UserName=loginreader", info)
+        Assert.Contains("UserGroup=普通用户", info)
+        Assert.Contains("Upload_Level=1", info)
+    End Sub
+
+    <Fact>
+    Public Sub SendEmail_SendsTheRecommendationOrSaysItCannot()
+        Dim b As New Browser()
+        Dim url As String = site.Url("sendemail.aspx?tempurl=" & Uri.EscapeDataString("http://127.0.0.1/listview.aspx?newsid=7") & "&temptitle=" & Uri.EscapeDataString("推荐的文章"))
+        Dim fields As New Dictionary(Of String, String) From {
+            {"TextBox_send_name", "小明"}, {"TextBox_receive_name", "小红"}, {"TextBox_receive_email", "friend@localhost"},
+            {"TextBox_content", "看看"}, {"send_button", "发送"}}
+        b.Get(url)
+        Assert.Contains("EMAIL发送过程中出现错误", b.PostBack(fields))
+
+        Dim maildir As String = Path.Combine(site.WebRoot, "maildir")
+        Dim smtp As Process = Process.Start("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:25 -c aiosmtpd.handlers.Mailbox " & maildir)
+        Try
+            Threading.Thread.Sleep(2000)
+            b.Get(url)
+            Assert.Contains("EMAIL发送成功", b.PostBack(fields))
+        Finally
+            Process.Start("kill", "-TERM " & smtp.Id).WaitForExit()
+            smtp.WaitForExit(10000)
+        End Try
+        Dim read As New ProcessStartInfo("/usr/bin/python3", "-c ""import email,email.policy,glob,sys; m=email.message_from_binary_file(open(glob.glob(sys.argv[1]+'/new/*')[0],'rb'),policy=email.policy.default); print(m['Subject']); print(m.get_body().get_content()); print([a.get_filename() for a in m.iter_attachments()])"" " & maildir)
+        read.UseShellExecute = False
+        read.RedirectStandardOutput = True
+        read.StandardOutputEncoding = System.Text.Encoding.UTF8
+        read.EnvironmentVariables("PYTHONIOENCODING") = "utf-8"
+        Dim message As String = Process.Start(read).StandardOutput.ReadToEnd()
+        Assert.Contains("你的朋友小明给你推荐的文章：推荐的文章", message)
+        Assert.Contains("请从这个地址浏览：http://127.0.0.1/listview.aspx?newsid=7", message)
+        Assert.Contains("dxlog1.gif", message)
+    End Sub
+
+    <Fact>
+    Public Sub Quote_ColoursKeywordsOfTheChosenLanguage()
+        Dim b As New Browser()
+        b.Get(site.Url("admin/htmledit/quote.aspx"))
+        Dim html As String = b.PostBack(New Dictionary(Of String, String) From {{"TextBox1", "Dim s As String = ""<b>"""}, {"DropDownList1", "VB"}, {"Button1", "转换"}})
+        Dim code As String = Value(html, "quotecontent")
+        Assert.Contains("以下是VB代码引用", code)
+        Assert.Contains("<font color=Blue>Dim</font>", code)
+        Assert.Contains("<font color=Red>String</font>", code)
+        Assert.Contains("&lt;b&gt;", code)
+        b.Get(site.Url("admin/htmledit/quote.aspx"))
+        html = b.PostBack(New Dictionary(Of String, String) From {{"TextBox1", "Dim <i>"}, {"DropDownList1", "Normal"}, {"Button1", "转换"}})
+        code = Value(html, "quotecontent")
+        Assert.Contains("<pre>Dim &lt;i&gt;</pre>", code)
+    End Sub
+
+    <Fact>
+    Public Sub Upload_ResizesAndStoresAnImageForAMemberOnly()
+        Dim b As New Browser()
+        b.Get(site.Url("admin/htmledit/uploadfile.aspx"))
+        Assert.EndsWith("/admin/htmledit/filenotfound.aspx", b.LastUrl)
+
+        Register(New Browser(), "uploader")
+        LogIn(b, "uploader", "pass123")
+        b.Get(site.Url("admin/htmledit/uploadfile.aspx"))
+        Assert.Contains("错误！", b.PostBackFile(New Dictionary(Of String, String) From {{"button_upfile", "上传"}}, "inpfileup", "", New Byte() {}))
+
+        Dim png As New MemoryStream()
+        Using picture As New Bitmap(320, 240)
+            picture.Save(png, Imaging.ImageFormat.Png)
+        End Using
+        b.Get(site.Url("admin/htmledit/uploadfile.aspx"))
+        Dim html As String = b.PostBackFile(New Dictionary(Of String, String) From {{"button_upfile", "上传"}}, "inpfileup", "photo.png", png.ToArray())
+        Dim url As String = Value(html, "uploadfileurl")
+        Assert.Matches("^/uploadfile/\d+\.png$", url)
+        Using stored As Image = Image.FromFile(Path.Combine(site.WebRoot, url.TrimStart("/"c)))
+            Assert.Equal(160, stored.Width)
+            Assert.Equal(120, stored.Height)
+        End Using
+        Dim served As HttpWebResponse = CType(WebRequest.Create(site.Url(url.TrimStart("/"c))).GetResponse(), HttpWebResponse)
+        Assert.Equal("image/png", served.ContentType)
+        served.Close()
+    End Sub
+End Class
