@@ -80,9 +80,10 @@ Public Class admin_logmang
     Private Sub backup_button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles backup_button.Click
         Dim temp_time As String = System.IO.File.GetLastAccessTime(_temp_xmlfilename)
         Dim temp_filename As String = System.IO.Path.GetFileName(_temp_xmlfilename)
-        ' Only "-", " " and ":" are stripped, so the stamp depends on how the server culture
+        ' Only "-", "/", " " and ":" are stripped, so the stamp depends on how the server culture
         ' formats the last access time.
         temp_time = Replace$(temp_time, "-", "")
+        temp_time = Replace$(temp_time, "/", "")
         temp_time = Replace$(temp_time, " ", "")
         temp_time = Replace$(temp_time, ":", "")
         ' Every dot gets the stamp, so "log.xml" becomes "log_<stamp>.xml", and a name with

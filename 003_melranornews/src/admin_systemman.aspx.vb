@@ -180,13 +180,13 @@ Public Class admin_systemman
         Dim _sqlselect As String
         Dim _sqlquery As String
         If Me.add_user_button.Text = "增加新管理员" Then
-            _sqlselect = "SELECT * FROM ArticleAdmin where username='" & SqlText(_addusername) & " '"
+            _sqlselect = "SELECT * FROM ArticleAdmin where username='" & SqlText(_addusername) & "'"
             '增加新管理员
             _sqlquery = "Insert into ArticleAdmin (Username,Truename,Passwd,typeselect,oskey,M_id) values " & _
             "('" & SqlText(_addusername) & "','" & SqlText(_addtruename) & "','" & SqlText(_addpassword) & "','" & SqlText(_user_manage_D) & "','" & SqlText(_user_power_D) & "'," & _m_id & ")"
         ElseIf Me.add_user_button.Text = "编辑管理员信息" Then
             Dim _deeditid As Integer = editid.Text
-            _sqlselect = "SELECT * FROM ArticleAdmin where username='" & SqlText(_addusername) & " ' and id <> " & _deeditid & " "
+            _sqlselect = "SELECT * FROM ArticleAdmin where username='" & SqlText(_addusername) & "' and id <> " & _deeditid & " "
             _sqlquery = "UPDATE ArticleAdmin set Username = '" & SqlText(_addusername) & "',Truename='" & SqlText(_addtruename) & "',Passwd='" & SqlText(_addpassword) & "',typeselect='" & SqlText(_user_manage_D) & "',oskey='" & SqlText(_user_power_D) & "',M_id=" & _m_id & " WHERE id = " & _deeditid & ""
         End If
 

@@ -96,6 +96,13 @@ Public Class Browser
     Public LastUrl As String
     Public Html As String
 
+    ''' <summary>Clicks a postback link of the grid row that shows rowText.</summary>
+    Public Function ClickInRow(ByVal rowText As String, ByVal linkText As String) As String
+        Dim row As String = Regex.Match(Html, "<tr[^>]*>(?:(?!</tr>).)*" & Regex.Escape(rowText) & "(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Value
+        Dim target As String = Regex.Match(row, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">" & linkText & "<").Groups(1).Value
+        Return PostBack(New Dictionary(Of String, String) From {{"__EVENTTARGET", target}})
+    End Function
+
     Public Function [Get](ByVal url As String) As String
         Return Send(url, Nothing)
     End Function

@@ -1,0 +1,151 @@
+Public Class AdminSiteTests
+    Implements IClassFixture(Of SiteHost)
+
+    Private ReadOnly site As SiteHost
+
+    Public Sub New(ByVal site As SiteHost)
+        Me.site = site
+    End Sub
+
+    Private Function Admin(Optional ByVal name As String = "admin", Optional ByVal password As String = "admin") As Browser
+        Dim b As New Browser()
+        AdminArticleTests.AdminLogIn(site, b, name, password)
+        Return b
+    End Function
+
+    Private Shared Function Fields(ByVal ParamArray pairs As String()) As Dictionary(Of String, String)
+        Dim all As New Dictionary(Of String, String)
+        For i As Integer = 0 To pairs.Length - 1 Step 2
+            all(pairs(i)) = pairs(i + 1)
+        Next
+        Return all
+    End Function
+
+    <Fact>
+    Public Sub Topics_AreAddedRenamedAndDeletedWhileTheirArticlesStay()
+        Dim b As Browser = Admin()
+        b.Get(site.Url("admin/admin_zhuanti.aspx"))
+        Assert.Contains("增加专题…科技专题…成功", b.PostBack(Fields("add_zhuanti_name", "科技专题", "add_zhuanti", "增加专题")))
+        Dim id As String = site.Sql("SELECT zhuantiid FROM zhuanti WHERE zhuantiname='科技专题'")
+        Dim article As Integer = site.AddArticle("专题里的文章", True)
+        site.Sql("UPDATE article SET zhuantiid=" & id & " WHERE newsid=" & article)
+        Assert.Contains("value=""科技专题""", b.ClickInRow(">科技专题<", "编辑"))
+        Assert.Contains("更新专题…科学专题…成功", b.PostBack(Fields("zhuanti_edit_text", "科学专题", "edit_zhuanti", "更新专题")))
+        Assert.Contains("删除专题…科学专题…成功", b.ClickInRow(">科学专题<", "删除"))
+        Assert.Equal("0", site.Sql("SELECT count(*) FROM zhuanti WHERE zhuantiid=" & id))
+        Assert.Equal("0|2", site.Sql("SELECT zhuantiid,shenghe FROM article WHERE newsid=" & article))
+    End Sub
+
+    <Fact>
+    Public Sub Categories_TypesAreAddedRenamedAndDeletedOnlyWhenEmpty()
+        Dim b As Browser = Admin()
+        b.Get(site.Url("admin/admin_sort_next.aspx"))
+        Assert.EndsWith("/admin/admin_sort.aspx", b.LastUrl)
+        Assert.Contains("admin_sort_next.aspx?nclassid=1&amp;nclass=新闻中心", b.Html)
+        b.Get(site.Url("admin/admin_sort_next.aspx?nclassid=1&nclass=" & Uri.EscapeDataString("新闻中心")))
+        Assert.Contains("增加栏目…体育…成功", b.PostBack(Fields("add_sort_name", "体育", "add_sort_button", "增加栏目")))
+        Dim typeid As String = site.Sql("SELECT typeid FROM type WHERE type='体育'")
+        Dim article As Integer = site.AddArticle("体育新闻", True, CInt(typeid))
+        b.ClickInRow(">体育<", "编辑")
+        Assert.Contains("更新栏目…运动…成功！<BR>其下所属的文章的栏目也同时成功", b.PostBack(Fields("edit_sort_name", "运动", "Button_edittype", "更新栏目")))
+        Assert.Equal("运动", site.Sql("SELECT typename FROM article WHERE newsid=" & article))
+        b.ClickInRow(">运动<", "删除")
+        Assert.Contains("的栏目失败", b.PostBack(Fields("Button_deltype", "删除栏目")))
+        b.ClickInRow(">运动<", "删除")
+        Assert.Contains("栏目名为：运动 的栏目成功", b.PostBack(Fields("Button_delarticle", "删除栏目下的文章")))
+        b.ClickInRow(">运动<", "删除")
+        Assert.Contains("删除序号为" & typeid & "的栏目成功", b.PostBack(Fields("Button_deltype", "删除栏目")))
+        Assert.Equal("0|0", site.Sql("SELECT count(*), (SELECT count(*) FROM article WHERE newsid=" & article & ") FROM type WHERE typeid=" & typeid))
+    End Sub
+
+    <Fact>
+    Public Sub UserGroups_AreAddedEditedAndDeletedOnlyWhenEmpty()
+        Dim b As Browser = Admin()
+        b.Get(site.Url("admin/admin_inputuser.aspx"))
+        Assert.Contains("增加新用户组 &#39;编辑组&#39; 成功", b.PostBack(Fields("usergroupname", "编辑组", "htmllevel", "1", "uploadlevel", "0", "shenghelevel", "1", "montheplanlevel", "0", "addusergroup", "增加用户组")))
+        Dim id As String = site.Sql("SELECT UserGroupId FROM UserGroup WHERE UserGroup='编辑组'")
+        Assert.Contains("admin_GroupUser.aspx?UserGroupId=" & id & "&amp;UserGroup=编辑组", b.Html)
+        b.ClickInRow(">编辑组<", "编辑")
+        Assert.Contains("编辑用户组 &#39;编辑部&#39; 成功", b.PostBack(Fields("username", "编辑部", "user_html", "1", "user_upload", "1", "user_shenghe", "0", "user_login", "1", "add_user_button", "编辑用户组")))
+        Assert.Equal("编辑部|1|1|0|1", site.Sql("SELECT UserGroup,Html_Level,Upload_Level,ShengHe_Level,MonthePlan_level FROM UserGroup WHERE UserGroupId=" & id))
+        site.Sql("INSERT INTO UserDB (UserName,UserGroupId,UserGroup) VALUES ('组员'," & id & ",'编辑部')")
+        Assert.Contains("删除用户组不成功", b.ClickInRow(">编辑部<", "删除"))
+        site.Sql("DELETE FROM UserDB WHERE UserName='组员'")
+        Assert.Contains("的用户组成功", b.ClickInRow(">编辑部<", "删除"))
+        Assert.Equal("0", site.Sql("SELECT count(*) FROM UserGroup WHERE UserGroupId=" & id))
+    End Sub
+
+    <Fact>
+    Public Sub GroupUsers_AreListedEditedAndDeleted()
+        Dim reader As New Browser()
+        reader.Get(site.Url("user_reg.aspx"))
+        reader.PostBack(Fields("UsersName", "组内用户", "UsersPwd", "old123", "ConfirmPwd", "old123", "passwordquestion", "q", "questionanswer", "a",
+                               "UsersEmail", "u@localhost", "DropDownList_userognization", "学生", "btnReg", "注册"))
+        Dim b As Browser = Admin()
+        b.Get(site.Url("admin/admin_GroupUser.aspx?UserGroupId=1&UserGroup=" & Uri.EscapeDataString("普通用户")))
+        Assert.Contains(">组内用户<", b.ClickInRow(">组内用户<", "编辑"))
+        Assert.Contains("编辑用户 &#39;组内用户&#39; 成功", b.PostBack(Fields("edit_usergroup", "5", "edit_lockuser", "on", "edit_password", "new456", "edit_button", "修改用户")))
+        Assert.Equal("5|校内一般用户|1", site.Sql("SELECT UserGroupId,UserGroup,LockUser FROM UserDB WHERE UserName='组内用户'"))
+        reader.Get(site.Url("userlogin.aspx"))
+        Assert.Contains("被系统管理员封锁", reader.PostBack(Fields("username", "组内用户", "password", "new456", "login_button", "登录")))
+        b.Get(site.Url("admin/admin_GroupUser.aspx?UserGroupId=5&UserGroup=x"))
+        Assert.Contains("删除用户 &#39;组内用户&#39; 成功", b.ClickInRow(">组内用户<", "删除"))
+        Assert.Equal("0", site.Sql("SELECT count(*) FROM UserDB WHERE UserName='组内用户'"))
+    End Sub
+
+    <Fact>
+    Public Sub Administrators_AreAddedEditedAndDeletedAndOnlySuperMayManage()
+        Dim b As Browser = Admin()
+        b.Get(site.Url("admin/admin_systemman.aspx"))
+        Dim add As Dictionary(Of String, String) = Fields("addusername", "editor", "addtruename", "小编", "addpassword", "pw1", "user_power_D", "normal", "user_manage_D", "", "add_user_button", "增加新管理员")
+        Assert.Contains("增加新管理员editor成功", b.PostBack(add))
+        Assert.Contains("增加新管理员editor失败", b.PostBack(add))
+        b.ClickInRow(">editor<", "编辑")
+        Assert.Contains("value=""编辑管理员信息""", b.Html)
+        Assert.Contains("编辑管理员信息editor成功", b.PostBack(Fields("addusername", "editor", "addtruename", "小编二", "addpassword", "pw2", "user_power_D", "normal", "user_manage_D", "", "add_user_button", "编辑管理员信息")))
+        Assert.Equal("1|小编二|pw2|normal", site.Sql("SELECT count(*),TrueName,PassWD,OsKey FROM ArticleAdmin WHERE UserName='editor'"))
+
+        Dim normal As Browser = Admin("editor", "pw2")
+        Assert.EndsWith("/admin/admin_first.aspx", normal.LastUrl)
+        For Each page As String In New String() {"admin_systemman.aspx", "admin_system.aspx", "admin_logmang.aspx", "admin_sort_next.aspx?nclassid=1"}
+            normal.Get(site.Url("admin/" & page))
+            Assert.EndsWith("/admin/index.aspx", normal.LastUrl)
+        Next
+
+        b.Get(site.Url("admin/admin_systemman.aspx"))
+        Assert.Contains("的管理员成功", b.ClickInRow(">editor<", "删除"))
+        Assert.Equal("0", site.Sql("SELECT count(*) FROM ArticleAdmin WHERE UserName='editor'"))
+    End Sub
+
+    <Fact>
+    Public Sub SiteSettings_UpdateTheDatabaseAndTheFooterAtOnce()
+        Dim b As Browser = Admin()
+        b.Get(site.Url("admin/admin_system.aspx"))
+        Dim html As String = b.PostBack(Fields("WebTitle", "新标题", "Weburl", "http://127.0.0.1/", "copyright", "新版权", "webmastermail", "m@localhost",
+            "addreadme", "说明", "opentime", "2005-01-01", "badword", "", "SMTPServer", "127.0.0.1", "ipstart", "127.0.0.0", "ipend", "127.0.0.255",
+            "iflockip", "0", "uploadFlag", "0", "EmailFlag", "1", "htmlurl", "0", "system_edit", "保存设置"))
+        Assert.Contains("更新系统设置成功", html)
+        Assert.Equal("新版权|新标题", site.Sql("SELECT copyright,WebTitle FROM websystem"))
+        html = New Browser().Get(site.Url("index.aspx"))
+        Assert.Contains(">新版权<", html)
+        Assert.Contains(">新标题<", html)
+    End Sub
+
+    <Fact>
+    Public Sub Logs_AreShownBackedUpAndReset()
+        Dim b As Browser = Admin()
+        b.Get(site.Url("admin/admin_zhuanti.aspx"))
+        b.PostBack(Fields("add_zhuanti_name", "日志专题", "add_zhuanti", "增加专题"))
+        Dim html As String = b.Get(site.Url("admin/admin_logmang.aspx?action=usereventlog"))
+        Assert.Contains("增加专题…日志专题…成功", html)
+        html = b.PostBack(Fields("backup_button", "用户操作日志备份"))
+        Dim backup As String = Text.RegularExpressions.Regex.Match(html, "备份日志为：xml/(event_\d+\.xml)").Groups(1).Value
+        Assert.Contains("日志专题", File.ReadAllText(Path.Combine(site.WebRoot, "xml", backup)))
+        b.Get(site.Url("admin/admin_logmang.aspx?action=usereventlog"))
+        html = b.PostBack(Fields("delete_button", "删除用户操作日志"))
+        Assert.Contains("删除用户操作日志成功", html)
+        html = b.Get(site.Url("admin/admin_logmang.aspx?action=usereventlog"))
+        Assert.DoesNotContain("日志专题", html)
+        Assert.Contains("删除用户操作日志成功", html)
+    End Sub
+End Class
