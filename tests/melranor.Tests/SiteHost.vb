@@ -34,7 +34,7 @@ Public Class SiteHost
         Dim deadline As Date = Date.Now.AddSeconds(120)
         Do
             Try
-                Dim probe As HttpWebRequest = CType(WebRequest.Create(Url("js/error.htm")), HttpWebRequest)
+                Dim probe As HttpWebRequest = CType(WebRequest.Create(Url("admin/htmledit/filenotfound.aspx")), HttpWebRequest)
                 probe.GetResponse().Close()
                 Exit Do
             Catch ex As WebException
