@@ -55,8 +55,9 @@ Public Class admin_GroupUser
 
     Public Sub user_delete(ByVal s As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs)
         Dim userid As Integer = DataGrid1.DataKeys(e.Item.ItemIndex)
-        Dim userinfo As CheckUserState = Users().Getuserinfo(userid)
-        Users().DelSelectUserDB(userid)
+        Dim userclass As iUserClass = Users()
+        Dim userinfo As CheckUserState = userclass.Getuserinfo(userid)
+        userclass.DelSelectUserDB(userid)
         Done("删除用户", "删除用户 '" & userinfo.UserName & "' 成功！")
     End Sub
 
