@@ -77,17 +77,13 @@ Public Class AdminSiteTests
 
     <Fact>
     Public Sub GroupUsers_AreListedEditedAndDeleted()
-        Dim reader As New Browser()
-        reader.Get(site.Url("user_reg.aspx"))
-        reader.PostBack(Fields("UsersName", "组内用户", "UsersPwd", "old123", "ConfirmPwd", "old123", "passwordquestion", "q", "questionanswer", "a",
-                               "UsersEmail", "u@localhost", "DropDownList_userognization", "学生", "btnReg", "注册"))
+        FormTests.Register(site, New Browser(), "组内用户")
         Dim b As Browser = Admin()
         b.Get(site.Url("admin/admin_GroupUser.aspx?UserGroupId=1&UserGroup=" & Uri.EscapeDataString("普通用户")))
         Assert.Contains(">组内用户<", b.ClickInRow(">组内用户<", "编辑"))
         Assert.Contains("编辑用户 &#39;组内用户&#39; 成功", b.PostBack(Fields("edit_usergroup", "5", "edit_lockuser", "on", "edit_password", "new456", "edit_button", "修改用户")))
         Assert.Equal("5|校内一般用户|1", site.Sql("SELECT UserGroupId,UserGroup,LockUser FROM UserDB WHERE UserName='组内用户'"))
-        reader.Get(site.Url("userlogin.aspx"))
-        Assert.Contains("被系统管理员封锁", reader.PostBack(Fields("username", "组内用户", "password", "new456", "login_button", "登录")))
+        Assert.Contains("被系统管理员封锁", FormTests.LogIn(site, New Browser(), "组内用户", "new456"))
         b.Get(site.Url("admin/admin_GroupUser.aspx?UserGroupId=5&UserGroup=x"))
         Assert.Contains("删除用户 &#39;组内用户&#39; 成功", b.ClickInRow(">组内用户<", "删除"))
         Assert.Equal("0", site.Sql("SELECT count(*) FROM UserDB WHERE UserName='组内用户'"))

@@ -16,14 +16,14 @@ Public Class FormTests
         Return WebUtility.HtmlDecode(Regex.Match(html, "id=""" & id & """[^>]*value=""([^""]*)""").Groups(1).Value)
     End Function
 
-    Private Function Register(ByVal b As Browser, ByVal name As String) As String
+    Friend Shared Function Register(ByVal site As SiteHost, ByVal b As Browser, ByVal name As String) As String
         b.Get(site.Url("user_reg.aspx"))
         Return b.PostBack(New Dictionary(Of String, String) From {
             {"UsersName", name}, {"UsersPwd", "pass123"}, {"ConfirmPwd", "pass123"}, {"passwordquestion", "问"},
             {"questionanswer", "答"}, {"UsersEmail", name & "@localhost"}, {"DropDownList_userognization", "学生"}, {"btnReg", "注册"}})
     End Function
 
-    Private Function LogIn(ByVal b As Browser, ByVal name As String, ByVal password As String) As String
+    Friend Shared Function LogIn(ByVal site As SiteHost, ByVal b As Browser, ByVal name As String, ByVal password As String) As String
         b.Get(site.Url("userlogin.aspx"))
         Return b.PostBack(New Dictionary(Of String, String) From {{"username", name}, {"password", password}, {"login_button", "登录"}})
     End Function
@@ -34,18 +34,18 @@ Public Class FormTests
         Dim form As String = b.Get(site.Url("user_reg.aspx"))
         Assert.Matches("(?s)id=""username_val"".*controltovalidate.*UsersName", form)
         Assert.Contains("WebResource.axd", form)
-        Assert.Contains("注册成功", Register(b, "newreader"))
+        Assert.Contains("注册成功", Register(site, b, "newreader"))
         Assert.Equal("newreader|学生|普通用户", site.Sql("SELECT UserName,UserClass,UserGroup FROM UserDB WHERE UserName='newreader'"))
-        Assert.Contains("此帐号已经存在", Register(New Browser(), "newreader"))
+        Assert.Contains("此帐号已经存在", Register(site, New Browser(), "newreader"))
     End Sub
 
     <Fact>
     Public Sub LogIn_SetsTheUserInfoCookieOrShowsTheError()
-        Register(New Browser(), "loginreader")
+        Register(site, New Browser(), "loginreader")
         Dim b As New Browser()
-        LogIn(b, "loginreader", "wrong")
+        LogIn(site, b, "loginreader", "wrong")
         Assert.Contains("请检查您的帐号和密码是否正确", b.Html)
-        Assert.Contains("登录成功", LogIn(b, "loginreader", "pass123"))
+        Assert.Contains("登录成功", LogIn(site, b, "loginreader", "pass123"))
         Dim raw As String = b.Cookies.GetCookies(New Uri(site.Url("")))("UserInfo").Value
         Dim info As String = System.Text.Encoding.UTF8.GetString(System.Text.Encoding.GetEncoding(28591).GetBytes(raw))
         Assert.Contains("UserName=loginreader", info)
@@ -106,8 +106,8 @@ Public Class FormTests
         b.Get(site.Url("admin/htmledit/uploadfile.aspx"))
         Assert.EndsWith("/admin/htmledit/filenotfound.aspx", b.LastUrl)
 
-        Register(New Browser(), "uploader")
-        LogIn(b, "uploader", "pass123")
+        Register(site, New Browser(), "uploader")
+        LogIn(site, b, "uploader", "pass123")
         b.Get(site.Url("admin/htmledit/uploadfile.aspx"))
         Assert.Contains("错误！", b.PostBackFile(New Dictionary(Of String, String) From {{"button_upfile", "上传"}}, "inpfileup", "", New Byte() {}))
 

@@ -96,11 +96,15 @@ Public Class Browser
     Public LastUrl As String
     Public Html As String
 
+    ''' <summary>Clicks the postback link showing linkText, within the given part of the last page.</summary>
+    Public Function Click(ByVal linkText As String, Optional ByVal part As String = Nothing) As String
+        Dim target As String = Regex.Match(If(part, Html), "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">" & linkText & "<").Groups(1).Value
+        Return PostBack(New Dictionary(Of String, String) From {{"__EVENTTARGET", target}})
+    End Function
+
     ''' <summary>Clicks a postback link of the grid row that shows rowText.</summary>
     Public Function ClickInRow(ByVal rowText As String, ByVal linkText As String) As String
-        Dim row As String = Regex.Match(Html, "<tr[^>]*>(?:(?!</tr>).)*" & Regex.Escape(rowText) & "(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Value
-        Dim target As String = Regex.Match(row, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">" & linkText & "<").Groups(1).Value
-        Return PostBack(New Dictionary(Of String, String) From {{"__EVENTTARGET", target}})
+        Return Click(linkText, Regex.Match(Html, "<tr[^>]*>(?:(?!</tr>).)*" & Regex.Escape(rowText) & "(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Value)
     End Function
 
     Public Function [Get](ByVal url As String) As String

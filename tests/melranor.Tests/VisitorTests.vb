@@ -15,10 +15,6 @@ Public Class VisitorTests
         Return html.Substring(start, html.IndexOf("new_top") - start)
     End Function
 
-    Private Shared Function Target(ByVal html As String, ByVal text As String) As String
-        Return Regex.Match(html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">" & text & "<").Groups(1).Value
-    End Function
-
     <Fact>
     Public Sub HomePage_ShowsPublishedArticlesOnly()
         site.AddArticle("首页已发布", True, 10)
@@ -40,7 +36,7 @@ Public Class VisitorTests
         Assert.Equal(17, Regex.Matches(Grid(first), ">分页\d\d<").Count)
         Assert.DoesNotContain("别的类型", Grid(first))
         Assert.Contains("listview.aspx?newsid=", first)
-        Dim second As String = b.PostBack(New Dictionary(Of String, String) From {{"__EVENTTARGET", Target(first, "下一页")}})
+        Dim second As String = b.Click("下一页")
         Assert.Equal(3, Regex.Matches(Grid(second), ">分页\d\d<").Count)
     End Sub
 
