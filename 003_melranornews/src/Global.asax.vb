@@ -92,7 +92,9 @@ Public Class flashGlobal
         Dim ltime As Date = CDate(Application.Item("StartTime"))
         stime = Date.Now
         Dim xx As System.TimeSpan = stime.Subtract(ltime)
-        Response.Write("<table width=" & Chr(34) & "100%" & Chr(34) & " border=" & Chr(34) & "0" & Chr(34) & " align=" & Chr(34) & "center" & Chr(34) & " cellpadding=" & Chr(34) & "0" & Chr(34) & " cellspacing=" & Chr(34) & "0" & Chr(34) & "><tr><td align='center' width='100%'><font color='Silver'>DOTNET新闻系统1.1B0811ACCESS版   MELRANOR  </font></td></tr></table></body></html>")
+        If Response.ContentType = "text/html" Then
+            Response.Write("<table width=" & Chr(34) & "100%" & Chr(34) & " border=" & Chr(34) & "0" & Chr(34) & " align=" & Chr(34) & "center" & Chr(34) & " cellpadding=" & Chr(34) & "0" & Chr(34) & " cellspacing=" & Chr(34) & "0" & Chr(34) & "><tr><td align='center' width='100%'><font color='Silver'>DOTNET新闻系统1.1B0811ACCESS版   MELRANOR  </font></td></tr></table></body></html>")
+        End If
 
     End Sub
     Sub Application_AuthenticateRequest(ByVal sender As Object, ByVal e As EventArgs)

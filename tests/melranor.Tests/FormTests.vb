@@ -40,6 +40,17 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub ValidatorScript_IsServedWithoutThePageFooter()
+        Dim b As New Browser()
+        Dim scripts As MatchCollection = Regex.Matches(b.Get(site.Url("user_reg.aspx")), "src=""/(WebResource.axd[^""]+)""")
+        Assert.NotEmpty(scripts)
+        For Each script As Match In scripts
+            Assert.DoesNotContain("</html>", b.Get(site.Url(WebUtility.HtmlDecode(script.Groups(1).Value))))
+        Next
+        Assert.EndsWith("</table></body></html>", b.Get(site.Url("user_reg.aspx")).TrimEnd())
+    End Sub
+
+    <Fact>
     Public Sub LogIn_SetsTheUserInfoCookieOrShowsTheError()
         Register(site, New Browser(), "loginreader")
         Dim b As New Browser()
