@@ -13,7 +13,7 @@
   <tr><td>作者</td><td><asp:TextBox id="article_author" runat="server" /> 来源 <asp:TextBox id="article_comefrom" runat="server" /></td></tr>
   <tr><td>关键词</td><td><asp:TextBox id="about_word" runat="server" /> 图片 <asp:TextBox id="picurl" runat="server" /></td></tr>
   <tr><td></td><td><asp:CheckBox id="article_tj" runat="server" Text="推荐" /> <asp:CheckBox id="article_shenghe" runat="server" Text="发布" /></td></tr>
-  <tr><td>内容</td><td><melranor:flashhtmledit id="Flashhtmledit1" runat="server" /></td></tr>
+  <tr><td>内容</td><td style="height:400px"><melranor:flashhtmledit id="Flashhtmledit1" runat="server" /></td></tr>
 </table>
 </form>
 </body>

@@ -11,6 +11,7 @@
 <asp:Panel id="insercode" runat="server" Visible="false">
   代码已转换，插入到编辑器中。
   <input type="hidden" id="quotecontent" runat="server" />
+  <script type="text/javascript">opener.imageURL = document.getElementById('quotecontent').value; opener.InsertNewImagea(); window.close();</script>
 </asp:Panel>
 </form>
 </body>

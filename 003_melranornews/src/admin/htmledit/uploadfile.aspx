@@ -9,7 +9,7 @@
 <asp:Panel id="Panel_message" runat="server" Visible="false"><asp:Image id="Image1" runat="server" /></asp:Panel>
 <asp:Panel id="Panel_insertbutton" runat="server" Visible="false">
   <input type="hidden" id="uploadfileurl" runat="server" />
-  <input type="button" value="插入图片" onclick="window.returnValue=document.getElementById('uploadfileurl').value;window.close();" />
+  <input type="button" value="插入图片" onclick="opener.imageURL='src=&quot;'+document.getElementById('uploadfileurl').value+'&quot;';opener.AltText='';opener.InsertNewImage();window.close();" />
 </asp:Panel>
 </form>
 </body>
