@@ -97,6 +97,7 @@ Public Class Admin_editview
     Private Sub OnEditorHTMLSaved(ByVal sender As Object, ByVal e As melranor.editor.flashhtmledit.EditorEventArgs) Handles Flashhtmledit1.EditorHTMLSaved
         '-----------------------------------------------完成修改，正在保存中-----------------------------------------------------
         If Session("KEY") <> "super" And Session("KEY") <> "check" And Session("KEY") <> "normal" Then Response.Redirect("article_save.aspx?action=nologin") : Exit Sub
+        If Request.Params.Item("typeid") = "" Then readme_add.Text = "请选择栏目" : Exit Sub
         Dim addInfo As ArticleAddInfo
         addInfo.ArticleNewsId = _newsid '文章ID
         addInfo.ArticleAboutKey = Request.Params.Item("about_word").Trim() '关键词

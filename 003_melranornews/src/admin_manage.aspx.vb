@@ -121,6 +121,8 @@ Public Class admin_manage
                 sql_key = " and zhuantiid=" & CLng(Val(classification))
             End If
         End If
+        Dim shenghe As String = "2"
+        If Request.QueryString("shenghe") = "1" Then shenghe = "1" : si = si & "_shenghe1"
         '处理搜索操作
         Dim key As String
         Dim searchtypeway2 As Integer
@@ -136,24 +138,25 @@ Public Class admin_manage
         searchtypeway2 = Request.QueryString("searchtype")
 
         If key <> "" Then
+            Dim likekey As String = key.Replace("'", "''")
             If searchtypeway2 = 0 Then
-                sql_key = sql_key & " and (title like '%" & key & "%')"
+                sql_key = sql_key & " and (title like '%" & likekey & "%')"
             End If
             If searchtypeway2 = 1 Then
-                sql_key = sql_key & " and (content like '%" & key & "%')"
+                sql_key = sql_key & " and (content like '%" & likekey & "%')"
             End If
             If searchtypeway2 = 2 Then
-                sql_key = sql_key & " and (dateandtime like '%" & key & "%')"
+                sql_key = sql_key & " and (dateandtime like '%" & likekey & "%')"
             End If
             If searchtypeway2 = 3 Then
-                sql_key = sql_key & " and (author like '%" & key & "%')"
+                sql_key = sql_key & " and (author like '%" & likekey & "%')"
             End If
             return_type.Text = "检索范围"
             return_title.Text = Request.QueryString("searchtypeway") & " <IMG height=""9"" src=""../images/dot.gif""> " & select_name & " <IMG height=""9"" src=""../images/dot.gif""> 检索词：" & key
             si = "search"
-            sql_value = "SELECT newsid,title,author,dateandtime,typeid,nclassid, shtmlurl, shtml_y FROM article where shenghe=2" & sql_key & " order by dateandtime desc,newsid asc"
+            sql_value = "SELECT newsid,title,author,dateandtime,typeid,nclassid, shtmlurl, shtml_y FROM article where shenghe=" & shenghe & sql_key & " order by dateandtime desc,newsid asc"
         Else
-            sql_value = "SELECT newsid,title,author,dateandtime,typeid,nclassid,zhuantiid, shtmlurl, shtml_y FROM article where shenghe=2" & sql_key & " order by dateandtime desc,newsid asc"
+            sql_value = "SELECT newsid,title,author,dateandtime,typeid,nclassid,zhuantiid, shtmlurl, shtml_y FROM article where shenghe=" & shenghe & sql_key & " order by dateandtime desc,newsid asc"
         End If
 
 
@@ -179,7 +182,7 @@ Public Class admin_manage
         myarticleclass.SetLogXmlDocument = ConfigurationSettings.AppSettings("logxml")
 
 
-        myarticleclass.Bulid_Pading(DataGridPading1, si, sql_value)
+        myarticleclass.Bulid_Pading(DataGridPading1, si, sql_value, shenghe = "2")
     End Sub
 
 

@@ -27,6 +27,7 @@ Public Class article_add
     End Sub
 
     Private Sub OnEditorHTMLSaved(ByVal sender As Object, ByVal e As melranor.editor.flashhtmledit.EditorEventArgs) Handles Flashhtmledit1.EditorHTMLSaved
+        If Not IsValid Then Exit Sub
         Dim addInfo As ArticleAddInfo
         addInfo.ArticleTitle = txttitle.Text.Trim()
         addInfo.ArticleContent = Flashhtmledit1.HTMLValue

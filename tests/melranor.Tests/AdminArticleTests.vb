@@ -121,4 +121,45 @@ Public Class AdminArticleTests
         Assert.Contains("已成功删除", b.PostBack(New Dictionary(Of String, String) From {{"Button_del_sh", "删除文章"}}))
         Assert.Equal("0", site.Sql("SELECT count(*) FROM article WHERE newsid=" & id))
     End Sub
+
+    <Fact>
+    Public Sub AddAndEdit_KeepApostrophesAndTheAdminSearchFindsThem()
+        Dim b As Browser = Admin()
+        Dim fields As New Dictionary(Of String, String) From {
+            {"txttitle", "It's a test"}, {"typeid", "typeid=1"}, {"zhuantiid", "0"}, {"article_author", "O'Neil"},
+            {"article_comefrom", "本站"}, {"about_word", "it's"}, {"picurl", ""}, {"article_shenghe", "on"}, {"HTMLContent", "<p>x</p>"}}
+        b.Get(site.Url("admin/article_add.aspx"))
+        Assert.Contains("文章添加成功", Save(b, fields))
+        Dim id As String = site.Sql("SELECT newsid FROM article WHERE author='O''Neil'")
+        b.Get(site.Url("admin/Admin_editview.aspx?newsid=" & id))
+        fields("txttitle") = "It's edited"
+        Assert.Contains("文章修改成功", Save(b, fields))
+        Assert.Contains("It&#39;s edited", New Browser().Get(site.Url("listview.aspx?newsid=" & id)))
+        Assert.Contains("Admin_editview.aspx?newsid=" & id & """", b.Get(site.Url("admin/admin_manage.aspx?searchtype=3&key=" & Uri.EscapeDataString("O'Neil"))))
+    End Sub
+
+    <Fact>
+    Public Sub AddAndEdit_RefuseAnArticleWithoutAType()
+        Dim id As Integer = site.AddArticle("有栏目", True)
+        Dim b As Browser = Admin()
+        For Each page As String In New String() {"admin/article_add.aspx", "admin/Admin_editview.aspx?newsid=" & id}
+            b.Get(site.Url(page))
+            Dim html As String = Save(b, New Dictionary(Of String, String) From {
+                {"txttitle", "无栏目"}, {"typeid", ""}, {"zhuantiid", "0"}, {"article_author", "a"},
+                {"article_comefrom", "b"}, {"about_word", "k"}, {"picurl", ""}, {"HTMLContent", "<p>x</p>"}})
+            Assert.Matches("id=""(typeid_val|readme_add)"" style=""color:Red;"">请选择栏目<", html)
+        Next
+        Assert.Equal("0|有栏目", site.Sql("SELECT (SELECT count(*) FROM article WHERE title='无栏目') || '|' || title FROM article WHERE newsid=" & id))
+    End Sub
+
+    <Fact>
+    Public Sub PendingArticles_AreReachedFromTheMenuForEditing()
+        Dim pending As Integer = site.AddArticle("待审菜单文章", False)
+        Dim published As Integer = site.AddArticle("已发布菜单文章", True)
+        Dim b As Browser = Admin()
+        Dim link As String = Regex.Match(b.Get(site.Url("admin/admin_first.aspx")), "href=""([^""]+)"">待审文章<").Groups(1).Value
+        Dim html As String = b.Get(site.Url("admin/" & link))
+        Assert.Contains("Admin_editview.aspx?newsid=" & pending & """", html)
+        Assert.DoesNotContain("Admin_editview.aspx?newsid=" & published & """", html)
+    End Sub
 End Class

@@ -9,7 +9,7 @@
 <asp:Label id="readme_add" runat="server" ForeColor="Red" /><br>
 <table border="0" cellpadding="3">
   <tr><td>标题</td><td><asp:TextBox id="txttitle" runat="server" Columns="60" /></td></tr>
-  <tr><td>栏目</td><td><asp:DropDownList id="typeid" runat="server" /> 专题 <asp:DropDownList id="zhuantiid" runat="server" /></td></tr>
+  <tr><td>栏目</td><td><asp:DropDownList id="typeid" runat="server" /><asp:RequiredFieldValidator id="typeid_val" runat="server" ControlToValidate="typeid" ErrorMessage="请选择栏目" /> 专题 <asp:DropDownList id="zhuantiid" runat="server" /></td></tr>
   <tr><td>作者</td><td><asp:TextBox id="article_author" runat="server" /> 来源 <asp:TextBox id="article_comefrom" runat="server" /></td></tr>
   <tr><td>关键词</td><td><asp:TextBox id="about_word" runat="server" /> 图片 <asp:TextBox id="picurl" runat="server" /></td></tr>
   <tr><td></td><td><asp:CheckBox id="article_tj" runat="server" Text="推荐" /> <asp:CheckBox id="article_shenghe" runat="server" Text="发布" /></td></tr>

@@ -85,9 +85,9 @@ namespace melranor.article.twotipclass
 			_addarticleinfo.ArticleNclassId=Convert.ToInt32(F_select_filed_from_Type(_addarticleinfo.ArticleTypeId,"nclassid"));
 			_addarticleinfo.ArticleTypeName=F_select_filed_from_Type(_addarticleinfo.ArticleTypeId,"type");
 			_addarticleinfo.ArticleContent=_tempasds.StringChangeSql(_addarticleinfo.ArticleContent);
-			_addarticleinfo.ArticleTitle=_tempasds.changechr(_addarticleinfo.ArticleTitle);
-			_addarticleinfo.ArticleAboutKey=_tempasds.changechr(_addarticleinfo.ArticleAboutKey);
-			_addarticleinfo.ArticleAuthor=_tempasds.changechr(_addarticleinfo.ArticleAuthor);
+			_addarticleinfo.ArticleTitle=SqlText(_tempasds.changechr(_addarticleinfo.ArticleTitle));
+			_addarticleinfo.ArticleAboutKey=SqlText(_tempasds.changechr(_addarticleinfo.ArticleAboutKey));
+			_addarticleinfo.ArticleAuthor=SqlText(_tempasds.changechr(_addarticleinfo.ArticleAuthor));
 			if(_doaction==DoArticleType.AddNews)
 			{
 				if (_action) 
