@@ -44,6 +44,7 @@ Public Class Admin_editview
         xp.SetDBConnstring = ConfigurationSettings.AppSettings("ConnstringA")
         xp.SetLogXmlDocument = ConfigurationSettings.AppSettings("logxml")
         xp.Addarticle_Sort(typeid, "addarticle_class_type")
+        xp.SetLogXmlDocument = ConfigurationSettings.AppSettings("eventxml")
         xp.Addarticle_Zhuanti(zhuantiid)
         _newsid = Request.QueryString("newsid")
         If (_newsid = 0) Then

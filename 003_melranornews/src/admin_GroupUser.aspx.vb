@@ -62,6 +62,7 @@ Public Class admin_GroupUser
     End Sub
 
     Private Sub edit_button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles edit_button.Click
+        If edit_usergroup.SelectedValue = "" Then message_label.Text = "请选择用户组！" : Exit Sub
         Dim userid As Integer = CInt(edit_userid.Value)
         Dim userclass As iUserClass = Users()
         Dim userinfo As CheckUserState = userclass.Getuserinfo(userid)

@@ -22,6 +22,7 @@ Public Class article_add
             xp.SetDBConnstring = ConfigurationSettings.AppSettings("ConnstringA")
             xp.SetLogXmlDocument = ConfigurationSettings.AppSettings("logxml")
             xp.Addarticle_Sort(typeid, "addarticle_class_type")
+            xp.SetLogXmlDocument = ConfigurationSettings.AppSettings("eventxml")
             xp.Addarticle_Zhuanti(zhuantiid)
         End If
     End Sub

@@ -66,7 +66,7 @@ Public Class zhuanti
 
         iarticle = HowToUsingMelranor.iArticleClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
         iarticle.SetDBConnstring = ConfigurationSettings.AppSettings("ConnstringA")
-        iarticle.SetLogXmlDocument = ConfigurationSettings.AppSettings("logxml")
+        iarticle.SetLogXmlDocument = ConfigurationSettings.AppSettings("eventxml")
 
         iarticle.Bulid_Pading(DataGridPading1, "article_zhuant", sqlqureyselect)
     End Sub

@@ -81,6 +81,7 @@ Public Class AdminSiteTests
         Dim b As Browser = Admin()
         b.Get(site.Url("admin/admin_GroupUser.aspx?UserGroupId=1&UserGroup=" & Uri.EscapeDataString("普通用户")))
         Assert.Contains(">组内用户<", b.ClickInRow(">组内用户<", "编辑"))
+        Assert.Contains("请选择用户组", b.PostBack(Fields("edit_usergroup", "", "edit_button", "修改用户")))
         Assert.Contains("编辑用户 &#39;组内用户&#39; 成功", b.PostBack(Fields("edit_usergroup", "5", "edit_lockuser", "on", "edit_password", "new456", "edit_button", "修改用户")))
         Assert.Equal("5|校内一般用户|1", site.Sql("SELECT UserGroupId,UserGroup,LockUser FROM UserDB WHERE UserName='组内用户'"))
         Assert.Contains("被系统管理员封锁", FormTests.LogIn(site, New Browser(), "组内用户", "new456"))
@@ -143,5 +144,88 @@ Public Class AdminSiteTests
         html = b.Get(site.Url("admin/admin_logmang.aspx?action=usereventlog"))
         Assert.DoesNotContain("日志专题", html)
         Assert.Contains("删除用户操作日志成功", html)
+    End Sub
+
+    <Fact>
+    Public Sub Topics_ShowAtOnceOnEveryTopicList()
+        Dim b As Browser = Admin()
+        b.Get(site.Url("admin/admin_zhuanti.aspx"))
+        b.PostBack(Fields("add_zhuanti_name", "先有专题", "add_zhuanti", "增加专题"))
+        Assert.Contains(">先有专题<", New Browser().Get(site.Url("zhuantilist.aspx")))
+        Assert.Contains(">先有专题<", b.Get(site.Url("admin/article_add.aspx")))
+        b.Get(site.Url("admin/admin_zhuanti.aspx"))
+        Assert.Contains(">后加专题<", b.PostBack(Fields("add_zhuanti_name", "后加专题", "add_zhuanti", "增加专题")))
+        Assert.Contains(">后加专题<", New Browser().Get(site.Url("zhuantilist.aspx")))
+        Assert.Contains(">后加专题<", b.Get(site.Url("admin/article_add.aspx")))
+    End Sub
+
+    <Fact>
+    Public Sub DataLog_IsBackedUpAndResetAfterATypeRename()
+        Dim b As Browser = Admin()
+        b.Get(site.Url("admin/admin_sort_next.aspx?nclassid=1&nclass=x"))
+        b.PostBack(Fields("add_sort_name", "日志栏目", "add_sort_button", "增加栏目"))
+        b.ClickInRow(">日志栏目<", "编辑")
+        b.PostBack(Fields("edit_sort_name", "日志栏目二", "Button_edittype", "更新栏目"))
+        For Each button As String() In New String()() {New String() {"backup_button", "数据操作日志备份", "备份数据操作日志成功"}, New String() {"delete_button", "删除数据操作日志", "删除数据操作日志成功"}}
+            Dim html As String = b.Get(site.Url("admin/admin_logmang.aspx"))
+            Dim log As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(html, "<textarea[^>]*>(.*?)</textarea>", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value)
+            Assert.Contains("<BR>", log)
+            Assert.Contains(button(2), b.PostBack(Fields("logEntryRepeater", log, button(0), button(1))))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Names_ThatDifferOnlyInCaseAreOneName()
+        FormTests.Register(site, New Browser(), "casereader")
+        Assert.Contains("此帐号已经存在", FormTests.Register(site, New Browser(), "CaseReader"))
+        Dim b As Browser = Admin("ADMIN", "admin")
+        Assert.EndsWith("/admin/admin_first.aspx", b.LastUrl)
+        For Each form As String() In New String()() {
+                New String() {"admin_zhuanti.aspx", "add_zhuanti_name", "add_zhuanti", "增加专题", "增加专题失败"},
+                New String() {"admin_sort_next.aspx?nclassid=1&nclass=x", "add_sort_name", "add_sort_button", "增加栏目", "增加栏目失败"},
+                New String() {"admin_inputuser.aspx", "usergroupname", "addusergroup", "增加用户组", "不成功"}}
+            For Each name As String In New String() {"casename", "CaseName"}
+                b.Get(site.Url("admin/" & form(0)))
+                b.PostBack(Fields(form(1), name, form(2), form(3), "htmllevel", "0", "uploadlevel", "0", "shenghelevel", "0", "montheplanlevel", "0"))
+            Next
+            Assert.Contains(form(4), b.Html)
+        Next
+        b.Get(site.Url("admin/admin_systemman.aspx"))
+        Assert.Contains("增加新管理员Admin失败", b.PostBack(Fields("addusername", "Admin", "addtruename", "另一个", "addpassword", "pw", "user_power_D", "normal", "user_manage_D", "", "add_user_button", "增加新管理员")))
+    End Sub
+End Class
+
+Public Class AdminPagingTests
+    Implements IClassFixture(Of SiteHost)
+
+    Private ReadOnly site As SiteHost
+
+    Public Sub New(ByVal site As SiteHost)
+        Me.site = site
+    End Sub
+
+    <Fact>
+    Public Sub GridCommands_OnPageTwoActOnTheRowClicked()
+        Dim rows As New Text.StringBuilder()
+        For i As Integer = 1 To 19
+            Dim n As String = i.ToString("00")
+            rows.Append("INSERT INTO zhuanti (zhuantiname) VALUES ('批量专题" & n & "');INSERT INTO type (type,nclassid) VALUES ('批量栏目" & n & "',1);" &
+                "INSERT INTO UserGroup (UserGroup) VALUES ('批量组" & n & "');INSERT INTO ArticleAdmin (UserName,TrueName,PassWD,OsKey) VALUES ('batch" & n & "','批量','x','normal');")
+        Next
+        site.Sql(rows.ToString())
+        Dim b As New Browser()
+        AdminArticleTests.AdminLogIn(site, b, "admin", "admin")
+        b.Get(site.Url("admin/admin_zhuanti.aspx"))
+        b.PostBack(New Dictionary(Of String, String) From {{"add_zhuanti_name", "批量专题20"}, {"add_zhuanti", "增加专题"}})
+        For Each list As String() In New String()() {New String() {"admin_zhuanti.aspx", "批量专题19"}, New String() {"admin_sort_next.aspx?nclassid=1&nclass=x", "批量栏目19"},
+                                                      New String() {"admin_inputuser.aspx", "批量组19"}, New String() {"admin_systemman.aspx", "batch19"}}
+            b.Get(site.Url("admin/" & list(0)))
+            b.Click("下一页")
+            Assert.Contains("value=""" & list(1) & """", b.ClickInRow(">" & list(1) & "<", "编辑"))
+        Next
+        b.Get(site.Url("admin/admin_zhuanti.aspx"))
+        b.Click("下一页")
+        b.ClickInRow(">批量专题19<", "删除")
+        Assert.Equal("0|1", site.Sql("SELECT count(*), (SELECT count(*) FROM zhuanti WHERE zhuantiname='批量专题02') FROM zhuanti WHERE zhuantiname='批量专题19'"))
     End Sub
 End Class

@@ -4,6 +4,10 @@ Imports System.Net.Sockets
 Imports System.Text
 Imports System.Text.RegularExpressions
 
+' Each test class starts a site of its own; they run one at a time, as every cache dependency of a
+' site holds an inotify instance and the machine allows 128 a user by default.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The site started as the README's start command starts it, from a copy of the web root with a
 ''' fresh database, on a loopback port of its own; a browser-like client with its own cookies.

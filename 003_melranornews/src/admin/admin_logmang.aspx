@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="true" Inherits="melranor.news.admin_logmang" %>
+<%@ Page Language="C#" AutoEventWireup="true" ValidateRequest="false" Inherits="melranor.news.admin_logmang" %>
 <%@ Register TagPrefix="melranor" Namespace="melranor.article.Components" Assembly="solmetia" %>
 <%@ Register TagPrefix="uc1" TagName="admin_top" Src="admin_top.ascx" %>
 <html>

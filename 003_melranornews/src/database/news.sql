@@ -1,21 +1,21 @@
 -- Schema and seed rows of the site's database (SQLite). The start script makes database/news.db
 -- from this file when it is missing.
 CREATE TABLE aNclass (Nclassid INTEGER PRIMARY KEY AUTOINCREMENT, Nclass TEXT);
-CREATE TABLE type (typeid INTEGER PRIMARY KEY AUTOINCREMENT, type TEXT, nclassid INTEGER DEFAULT 0, typetime TEXT DEFAULT CURRENT_TIMESTAMP);
-CREATE TABLE zhuanti (zhuantiid INTEGER PRIMARY KEY AUTOINCREMENT, zhuantiname TEXT, addusername TEXT);
+CREATE TABLE type (typeid INTEGER PRIMARY KEY AUTOINCREMENT, type TEXT COLLATE NOCASE, nclassid INTEGER DEFAULT 0, typetime TEXT DEFAULT CURRENT_TIMESTAMP);
+CREATE TABLE zhuanti (zhuantiid INTEGER PRIMARY KEY AUTOINCREMENT, zhuantiname TEXT COLLATE NOCASE, addusername TEXT);
 CREATE TABLE article (newsid INTEGER PRIMARY KEY AUTOINCREMENT, title TEXT, content TEXT, typeid INTEGER DEFAULT 0,
   nclassid INTEGER DEFAULT 0, typename TEXT, zhuantiid INTEGER DEFAULT 0, author TEXT, tjnews INTEGER DEFAULT 0,
   Nfrom TEXT, shenghe INTEGER DEFAULT 0, about TEXT, hits INTEGER DEFAULT 0, addauthor TEXT, picurl TEXT,
   picchk INTEGER DEFAULT 0, checkpeople TEXT DEFAULT '', dateandtime TEXT, shtml_y INTEGER DEFAULT 0, shtmlurl TEXT DEFAULT '');
-CREATE TABLE ArticleAdmin (id INTEGER PRIMARY KEY AUTOINCREMENT, UserName TEXT, TrueName TEXT, PassWD TEXT, OsKey TEXT,
+CREATE TABLE ArticleAdmin (id INTEGER PRIMARY KEY AUTOINCREMENT, UserName TEXT COLLATE NOCASE, TrueName TEXT, PassWD TEXT, OsKey TEXT,
   M_id INTEGER DEFAULT 0, TypeSelect TEXT DEFAULT '');
 CREATE TABLE counters (id INTEGER PRIMARY KEY, total INTEGER DEFAULT 0, today INTEGER DEFAULT 0, out_today INTEGER DEFAULT 0,
   inside_today INTEGER DEFAULT 0, yesterday INTEGER DEFAULT 0, monthe INTEGER DEFAULT 0, bmonth INTEGER DEFAULT 0, datee TEXT);
 CREATE TABLE websystem (copyright TEXT, WebTitle TEXT, addreadme TEXT, weburl TEXT, htmlurl INTEGER, webmastermail TEXT,
   EmailFlag INTEGER, SMTPServer TEXT, opentime TEXT, badword TEXT, uploadFlag INTEGER, iflockip INTEGER, interipstar TEXT, interipend TEXT);
-CREATE TABLE UserGroup (UserGroupId INTEGER PRIMARY KEY AUTOINCREMENT, UserGroup TEXT, Html_Level INTEGER DEFAULT 0,
+CREATE TABLE UserGroup (UserGroupId INTEGER PRIMARY KEY AUTOINCREMENT, UserGroup TEXT COLLATE NOCASE, Html_Level INTEGER DEFAULT 0,
   Upload_Level INTEGER DEFAULT 0, ShengHe_Level INTEGER DEFAULT 0, MonthePlan_level INTEGER DEFAULT 0);
-CREATE TABLE UserDB (UserId INTEGER PRIMARY KEY AUTOINCREMENT, UserName TEXT, UserPassword TEXT, UserClass TEXT, Quesion TEXT,
+CREATE TABLE UserDB (UserId INTEGER PRIMARY KEY AUTOINCREMENT, UserName TEXT COLLATE NOCASE, UserPassword TEXT, UserClass TEXT, Quesion TEXT,
   Answer TEXT, UserEmail TEXT, LockUser INTEGER DEFAULT 0, UserGroupId INTEGER, UserGroup TEXT, UserRegIP TEXT,
   UserLastIP TEXT, AddDate TEXT, LastLogin TEXT);
 CREATE TABLE UserClass (UserClassId INTEGER PRIMARY KEY AUTOINCREMENT, UserClassName TEXT);

@@ -280,6 +280,12 @@ namespace melranor.article.Components
 			DisplayPrevNext();
 			TurnPageDisplay();
 		}
+		protected override void OnInit(EventArgs e)
+		{
+			base.OnInit(e);
+			// View state is off and pages bind in Page_Load: a postback binds the page the user sees.
+			if(Page.IsPostBack) CurrentPageIndex=GetPadingPageindex;
+		}
 		protected override void OnLoad(EventArgs e)
 		{
 			ViewState["PageCount"]=PageCount;
