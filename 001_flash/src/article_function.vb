@@ -103,8 +103,8 @@ Public Class article_function
                 temp_cust_start = "<font color=""" & AttrText(temp_ubb_code) & """>"
                 temp_ubb_code2 = SearchUBB(temp_cust_code, "[color=" & temp_ubb_code & "]", "[/color]")
                 If temp_ubb_code2 <> "" Then
-                    temp_cust_code = temp_cust_code.Replace("[color=" & temp_ubb_code & "]", temp_cust_start)
-                    temp_cust_code = temp_cust_code.Replace(temp_cust_start & temp_ubb_code2 & "[/color]", temp_cust_start & temp_ubb_code2 & "</font>")
+                    temp_cust_code = Replace(temp_cust_code, "[color=" & temp_ubb_code & "]", temp_cust_start, 1, 1, 1)
+                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/color]", temp_cust_start & temp_ubb_code2 & "</font>", 1, 1, 1)
                 Else
                     Exit Do
                 End If
@@ -130,8 +130,8 @@ Public Class article_function
                 temp_cust_start = temp_cust_start.Replace("[/html]", "")
                 temp_cust_start = temp_cust_start.Replace("&lt;br&gt;", "<br>")
                 temp_cust_start = "<BR><table cellpadding=0 cellspacing=0 border=0 WIDTH=90% bgcolor=#000000 align=center><tr><td><table width=100% cellpadding=5 cellspacing=1 border=0><TR><TD BGCOLOR=#F8F8F8>" & temp_ubb_code
-                temp_cust_code = temp_cust_code.Replace("[quote]" & temp_ubb_code, temp_cust_start)
-                temp_cust_code = temp_cust_code.Replace(temp_cust_start & "[/quote]", temp_cust_start & "</td></tr></table></td></tr></table><br>")
+                temp_cust_code = Replace(temp_cust_code, "[quote]" & temp_ubb_code, temp_cust_start, 1, 1, 1)
+                temp_cust_code = Replace(temp_cust_code, temp_cust_start & "[/quote]", temp_cust_start & "</td></tr></table></td></tr></table><br>", 1, 1, 1)
             Else
                 Exit Do
             End If
@@ -147,8 +147,8 @@ Public Class article_function
             If temp_ubb_code <> "" Then
                 temp_cust_start = UrlAttr(furl(MsUBB(temp_ubb_code)))
                 temp_cust_start = "<img src='" & temp_cust_start
-                temp_cust_code = temp_cust_code.Replace("[img]" & temp_ubb_code, temp_cust_start)
-                temp_cust_code = temp_cust_code.Replace(temp_cust_start & "[/img]", temp_cust_start & "' align=center border=0 title=按此在新窗口浏览图片 onload=""javascript:if(this.width>250)this.width=250"" onclick=""window.open(this.src,'_blank');"">")
+                temp_cust_code = Replace(temp_cust_code, "[img]" & temp_ubb_code, temp_cust_start, 1, 1, 1)
+                temp_cust_code = Replace(temp_cust_code, temp_cust_start & "[/img]", temp_cust_start & "' align=center border=0 title=按此在新窗口浏览图片 onload=""javascript:if(this.width>250)this.width=250"" onclick=""window.open(this.src,'_blank');"">", 1, 1, 1)
             Else
                 Exit Do
             End If
@@ -165,8 +165,8 @@ Public Class article_function
                 temp_cust_start = "<a href=""" & UrlAttr(temp_ubb_code) & """ target=_blank>"
                 temp_ubb_code2 = SearchUBB(temp_cust_code, "[url=" & temp_ubb_code & "]", "[/url]")
                 If temp_ubb_code2 <> "" Then
-                    temp_cust_code = temp_cust_code.Replace("[url=" & temp_ubb_code & "]", temp_cust_start)
-                    temp_cust_code = temp_cust_code.Replace(temp_cust_start & temp_ubb_code2 & "[/url]", temp_cust_start & temp_ubb_code2 & "</a>")
+                    temp_cust_code = Replace(temp_cust_code, "[url=" & temp_ubb_code & "]", temp_cust_start, 1, 1, 1)
+                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/url]", temp_cust_start & temp_ubb_code2 & "</a>", 1, 1, 1)
                 Else
                     Exit Do
                 End If
@@ -184,17 +184,18 @@ Public Class article_function
         Do While temp_cust_code <> ""
             temp_ubb_code = SearchUBB(temp_cust_code, "[size=", "]")
             If temp_ubb_code <> "" And IsNumeric(temp_ubb_code) Then
-                If temp_ubb_code > 6 Then
-                    temp_ubb_code = 6
+                temp_cust_start = temp_ubb_code
+                If temp_cust_start > 6 Then
+                    temp_cust_start = 6
                 End If
-                If temp_ubb_code < 1 Then
-                    temp_ubb_code = 1
+                If temp_cust_start < 1 Then
+                    temp_cust_start = 1
                 End If
-                temp_cust_start = "<font size=" & temp_ubb_code & ">"
+                temp_cust_start = "<font size=" & temp_cust_start & ">"
                 temp_ubb_code2 = SearchUBB(temp_cust_code, "[size=" & temp_ubb_code & "]", "[/size]")
                 If temp_ubb_code2 <> "" Then
-                    temp_cust_code = temp_cust_code.Replace("[size=" & temp_ubb_code & "]", temp_cust_start)
-                    temp_cust_code = temp_cust_code.Replace(temp_cust_start & temp_ubb_code2 & "[/size]", temp_cust_start & temp_ubb_code2 & "</font>")
+                    temp_cust_code = Replace(temp_cust_code, "[size=" & temp_ubb_code & "]", temp_cust_start, 1, 1, 1)
+                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/size]", temp_cust_start & temp_ubb_code2 & "</font>", 1, 1, 1)
                 Else
                     Exit Do
                 End If
@@ -214,8 +215,8 @@ Public Class article_function
                 temp_cust_start = "<font face=""" & AttrText(temp_ubb_code) & """>"
                 temp_ubb_code2 = SearchUBB(temp_cust_code, "[font=" & temp_ubb_code & "]", "[/font]")
                 If temp_ubb_code2 <> "" Then
-                    temp_cust_code = temp_cust_code.Replace("[font=" & temp_ubb_code & "]", temp_cust_start)
-                    temp_cust_code = temp_cust_code.Replace(temp_cust_start & temp_ubb_code2 & "[/font]", temp_cust_start & temp_ubb_code2 & "</font>")
+                    temp_cust_code = Replace(temp_cust_code, "[font=" & temp_ubb_code & "]", temp_cust_start, 1, 1, 1)
+                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/font]", temp_cust_start & temp_ubb_code2 & "</font>", 1, 1, 1)
                 Else
                     Exit Do
                 End If
@@ -235,8 +236,8 @@ Public Class article_function
                 temp_cust_start = "<div align=""" & AttrText(temp_ubb_code) & """>"
                 temp_ubb_code2 = SearchUBB(temp_cust_code, "[align=" & temp_ubb_code & "]", "[/align]")
                 If temp_ubb_code2 <> "" Then
-                    temp_cust_code = temp_cust_code.Replace("[align=" & temp_ubb_code & "]", temp_cust_start)
-                    temp_cust_code = temp_cust_code.Replace(temp_cust_start & temp_ubb_code2 & "[/align]", temp_cust_start & temp_ubb_code2 & "</div>")
+                    temp_cust_code = Replace(temp_cust_code, "[align=" & temp_ubb_code & "]", temp_cust_start, 1, 1, 1)
+                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/align]", temp_cust_start & temp_ubb_code2 & "</div>", 1, 1, 1)
                 Else
                     Exit Do
                 End If
@@ -280,7 +281,7 @@ Public Class article_function
                 temp_cust_start = MsUBB(temp_cust_start)
                 temp_cust_end = SearchUBB(temp_cust_code, "[swf=" & temp_ubb_code & "]", "[/swf]")
                 If temp_cust_end <> "" Then
-                    temp_cust_code = temp_cust_code.Replace("[swf=" & temp_ubb_code & "]" & temp_cust_end & "[/swf]", temp_cust_start)
+                    temp_cust_code = Replace(temp_cust_code, "[swf=" & temp_ubb_code & "]" & temp_cust_end & "[/swf]", temp_cust_start, 1, 1, 1)
                     temp_cust_code = temp_cust_code.Replace(tempurl, UrlAttr(MsUBB(temp_cust_end)))
                 Else
                     Exit Do
@@ -413,8 +414,8 @@ Public Class article_function
             temp_ubb_code = SearchUBB(temp_cust_code, "[move]", "[/move]")
             If temp_ubb_code <> "" Then
                 temp_cust_start = "<MARQUEE scrollamount=3>" & temp_ubb_code
-                temp_cust_code = temp_cust_code.Replace("[move]" & temp_ubb_code, temp_cust_start)
-                temp_cust_code = temp_cust_code.Replace(temp_cust_start & "[/move]", temp_cust_start & "</marquee>")
+                temp_cust_code = Replace(temp_cust_code, "[move]" & temp_ubb_code, temp_cust_start, 1, 1, 1)
+                temp_cust_code = Replace(temp_cust_code, temp_cust_start & "[/move]", temp_cust_start & "</marquee>", 1, 1, 1)
             Else
                 Exit Do
             End If
