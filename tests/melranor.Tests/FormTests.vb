@@ -42,12 +42,13 @@ Public Class FormTests
     <Fact>
     Public Sub ValidatorScript_IsServedWithoutThePageFooter()
         Dim b As New Browser()
-        Dim scripts As MatchCollection = Regex.Matches(b.Get(site.Url("user_reg.aspx")), "src=""/(WebResource.axd[^""]+)""")
+        Dim page As String = b.Get(site.Url("user_reg.aspx"))
+        Assert.EndsWith("</table></body></html>", page.TrimEnd())
+        Dim scripts As MatchCollection = Regex.Matches(page, "src=""/(WebResource.axd[^""]+)""")
         Assert.NotEmpty(scripts)
         For Each script As Match In scripts
             Assert.DoesNotContain("</html>", b.Get(site.Url(WebUtility.HtmlDecode(script.Groups(1).Value))))
         Next
-        Assert.EndsWith("</table></body></html>", b.Get(site.Url("user_reg.aspx")).TrimEnd())
     End Sub
 
     <Fact>
