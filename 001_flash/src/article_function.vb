@@ -129,7 +129,7 @@ Public Class article_function
                 temp_cust_start = temp_cust_start.Replace("[html]", "")
                 temp_cust_start = temp_cust_start.Replace("[/html]", "")
                 temp_cust_start = temp_cust_start.Replace("&lt;br&gt;", "<br>")
-                temp_cust_start = "<BR><table cellpadding=0 cellspacing=0 border=0 WIDTH=90% bgcolor=#000000 align=center><tr><td><table width=100% cellpadding=5 cellspacing=1 border=0><TR><TD BGCOLOR=#F8F8F8>" & temp_ubb_code
+                temp_cust_start = "<BR><table cellpadding=0 cellspacing=0 border=0 WIDTH=90% bgcolor=#000000 align=center><tr><td><table width=100% cellpadding=5 cellspacing=1 border=0><TR><TD BGCOLOR=#F8F8F8>" & temp_cust_start
                 temp_cust_code = Replace(temp_cust_code, "[quote]" & temp_ubb_code, temp_cust_start, 1, 1, 1)
                 temp_cust_code = Replace(temp_cust_code, temp_cust_start & "[/quote]", temp_cust_start & "</td></tr></table></td></tr></table><br>", 1, 1, 1)
             Else
@@ -360,7 +360,7 @@ Public Class article_function
                     tempurl = "<a href=""" & UrlAttr(tempurl) & """ target=_blank title=点此下载><img src=""images/" + pic + """ border=0>  作者上传的文件：" & temp_end_code & "，点此下载</a>"
                     temp_cust_code = Replace(temp_cust_code, temp_ubb_code & temp_cust_start & "[/upload]", tempurl, 1, 1, 1)
                 Else
-                    Exit Do
+                    temp_cust_code = Replace(temp_cust_code, temp_ubb_code & temp_cust_start, MsUBB(temp_ubb_code) & temp_cust_start, 1, 1, 1)
                 End If
             Else
                 Exit Do
@@ -599,9 +599,9 @@ Public Class article_function
     Public Shared Function MsUBB(ByVal text As String)
         Dim strHTMLCode
         strHTMLCode = text
-        strHTMLCode = strHTMLCode.Replace("[", "[")
-        strHTMLCode = strHTMLCode.Replace("]", "]")
-        strHTMLCode = strHTMLCode.Replace("/", "/")
+        strHTMLCode = strHTMLCode.Replace("[", "[" & Chr(176))
+        strHTMLCode = strHTMLCode.Replace("]", Chr(176) & "]")
+        strHTMLCode = strHTMLCode.Replace("/", "/" & Chr(176))
         MsUBB = strHTMLCode
     End Function
 

@@ -18,4 +18,13 @@ Public Class FlashTests
         Assert.Contains("<font size=6>x</font> <font size=1>y</font>", html)
         Assert.DoesNotContain("[", html)
     End Sub
+
+    <Fact>
+    Public Sub FormatStr_LeavesQuotedAndLinkedTextAloneAndLinksEveryFileUpload()
+        Dim html As String = flash.article_function.FormatStr("[img]http://a.example/[b].gif[/img] [quote]a&lt;br&gt;[b]b[/b][/quote] [upload=jpg]p.jpg[/upload] [upload=zip]f.zip[/upload]")
+        Assert.Contains("<img src='http://a.example/[b].gif'", html)
+        Assert.Contains("#F8F8F8>a<br>[b]b[/b]</td>", html)
+        Assert.Contains("[upload=jpg]p.jpg[/upload]", html)
+        Assert.Contains("<a href=""f.zip"" target=_blank title=点此下载>", html)
+    End Sub
 End Class
