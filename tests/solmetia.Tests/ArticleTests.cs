@@ -52,6 +52,8 @@ namespace solmetia.Tests
 				Assert.True(a.DeleteArticle_Publiced_ID(1, site.Folder + "/", true));
 				Assert.False(a.GetArticle_View(1, false).ArticleBool);
 
+				Assert.StartsWith("Wrong|", a.DelSelectZhuanTi(99));
+
 				DataGrid grid = new DataGrid();
 				a.Bulid_Pading(grid, "search", "select newsid,title from article where shenghe=2", false);
 				Assert.Single(grid.Items);

@@ -35,14 +35,35 @@ namespace solmetia.Tests
 			f.SetUploadFileName = "note";
 			Assert.True(f.FileUpload(Posted("c:\\docs\\note.txt", new byte[] { 65, 66 })));
 			Assert.Equal("AB", File.ReadAllText(Path.Combine(folder, "note.txt")));
+			Assert.True(f.FileUpload(Posted("note.txt", new byte[] { 67 })));
+			Assert.Equal("C", File.ReadAllText(Path.Combine(folder, "note.txt")));
 
 			f = Files(folder);
-			Assert.False(f.FileUpload(Posted("run.exe", new byte[] { 1 })));
-			Assert.Equal("上传文件并非是系统规定的类型！", f.GetUploadFileMessage);
+			foreach (string name in new string[] { "run.exe", "run.aspxtxt", "runtxt" })
+			{
+				Assert.False(f.FileUpload(Posted(name, new byte[] { 1 })));
+				Assert.Equal("上传文件并非是系统规定的类型！", f.GetUploadFileMessage);
+			}
 			f = Files(folder);
 			Assert.False(f.FileUpload(Posted("big.zip", new byte[2000])));
 			Assert.Equal("上传文件超过系统规定的大小！", f.GetUploadFileMessage);
 			Assert.Single(Directory.GetFiles(folder));
+			Directory.Delete(folder, true);
+		}
+
+		[Fact]
+		public void AddSealTextImages_StoresAGifWithoutResizing()
+		{
+			string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+			Directory.CreateDirectory(folder);
+			MemoryStream gif = new MemoryStream();
+			using (System.Drawing.Bitmap picture = new System.Drawing.Bitmap(30, 20))
+				picture.Save(gif, System.Drawing.Imaging.ImageFormat.Gif);
+			iFileDoClass f = Files(folder);
+			f.SetAllowFileUpLoadSize = 100000;
+			Assert.True(f.AddSealTextImages(Posted("a.gif", gif.ToArray()), false, true, false));
+			using (System.Drawing.Image stored = System.Drawing.Image.FromFile(Path.Combine(folder, f.GetUploadFileName)))
+				Assert.Equal(30, stored.Width);
 			Directory.Delete(folder, true);
 		}
 

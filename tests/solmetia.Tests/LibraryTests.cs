@@ -30,6 +30,7 @@ namespace solmetia.Tests
 			Assert.Equal(16909060L - 1, a.ChangeIpAdressToInt64("1.2.3.4"));
 			Assert.True(a.CheckCharIsNumber("0123"));
 			Assert.False(a.CheckCharIsNumber("12a"));
+			Assert.Equal("私有网络内部地址", a.IpAddressChangeToTrueAddress("172.20.1.1"));
 		}
 
 		[Fact]

@@ -272,7 +272,7 @@ namespace melranor.article.Components
 		///<summary>
 		/// 设置文章列表显示的类名，默认=tdborder_wrop
 		///</summary>
-		[Category("控件样式"), Browsable(true), DefaultValue(""), Description("控件样式格式，请在样式表中自己定义！")]
+		[Category("控件样式"), Browsable(true), DefaultValue("tdborder_wrop"), Description("控件样式格式，请在样式表中自己定义！")]
 		public string SetTopCssClass
 		{
 			get
@@ -359,10 +359,11 @@ namespace melranor.article.Components
 
 			DataTable TopDataTable = new DataTable(); 
 			//设置检索语句
+			string _topfilter = _toptypename;
 			if (_toptypename != "")
-				_toptypename = " and " + _toptypename;	
+				_topfilter = " and " + _toptypename;	
 
-			_ArticleBase.Article_TopSelect(TopType.Content,_showtopnumber,TopDataTable,_toptypename);
+			_ArticleBase.Article_TopSelect(TopType.Content,_showtopnumber,TopDataTable,_topfilter);
 
 
 			TableRow tabRowTemp;
@@ -512,10 +513,11 @@ namespace melranor.article.Components
 
 			DataTable TopDataTable = new DataTable(); 
 			//设置检索语句
+			string _topfilter = _toptypename;
 			if (_toptypename != "")
-				_toptypename = " and " + _toptypename;	
+				_topfilter = " and " + _toptypename;	
 
-			_ArticleBase.Article_TopSelect(TopType.Pic,_showtopnumber,TopDataTable,_toptypename);
+			_ArticleBase.Article_TopSelect(TopType.Pic,_showtopnumber,TopDataTable,_topfilter);
 
 
 			TableRow tabRowTemp;
@@ -760,10 +762,11 @@ namespace melranor.article.Components
 
 			DataTable TopDataTable = new DataTable(); 
 			//设置检索语句
+			string _topfilter = _toptypename;
 			if (_toptypename != "")
-				_toptypename = " and " + _toptypename;	
+				_topfilter = " and " + _toptypename;	
 
-			_ArticleBase.Article_TopSelect(_showtoptype,_showtopnumber,TopDataTable,_toptypename);
+			_ArticleBase.Article_TopSelect(_showtoptype,_showtopnumber,TopDataTable,_topfilter);
 
 
 			TableRow tabRowTemp;

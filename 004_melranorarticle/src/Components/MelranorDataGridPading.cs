@@ -288,6 +288,7 @@ namespace melranor.article.Components
 		}
 		protected override void OnLoad(EventArgs e)
 		{
+			base.OnLoad(e);
 			ViewState["PageCount"]=PageCount;
 		}
 		/// <summary>
@@ -314,7 +315,7 @@ namespace melranor.article.Components
 			AllowPaging=true;//设置允许分页
 			// With view state off, paging state comes only from the session value.
 			EnableViewState=false;	
-			PageSize=_articlepagesize;//设置页面中的行数
+			PageSize=SetPadingPageSize;//设置页面中的行数
 			PagerStyle.Visible=false;
 			
 			HyperLinkColumn hyperlinkcolumn=new HyperLinkColumn();

@@ -28,18 +28,24 @@ namespace melranor.article.twotipclass
 			string _thisaddress = "";
 			OleDbConnection OleDbConn = new OleDbConnection(_dbconnstring);
 			OleDbConn.Open();
-			OleDbCommand find = new OleDbCommand(_tempselectstring,OleDbConn);
-			OleDbDataReader reader = find.ExecuteReader();
-			if (!(reader.Read()==true)) //数据库里无记录查找到未知地区
+			try
 			{
-				_thisaddress = "未知地区";
+				OleDbCommand find = new OleDbCommand(_tempselectstring,OleDbConn);
+				OleDbDataReader reader = find.ExecuteReader();
+				if (!(reader.Read()==true)) //数据库里无记录查找到未知地区
+				{
+					_thisaddress = "未知地区";
+				}
+				else
+				{
+					_thisaddress = reader["country"].ToString()+reader["city"].ToString();
+				}
+				reader.Close();
 			}
-			else
+			finally
 			{
-				_thisaddress = reader["country"].ToString()+reader["city"].ToString();
+				OleDbConn.Close();
 			}
-			reader.Close();
-			OleDbConn.Close();
 			return _thisaddress;
 		}
 	}

@@ -48,7 +48,7 @@ namespace melranor.article.twotipclass
 				//检测使用局域网是
 				if(_splitstring_1[0]=="10"||_splitstring_1[0]=="127")
 					_useripaddress="192.168.0.1";
-				if(_splitstring_1[0]=="172"&&_splitstring_1[1]=="16")
+				if(_splitstring_1[0]=="172"&&Convert.ToInt32(_splitstring_1[1])>=16&&Convert.ToInt32(_splitstring_1[1])<=31)
 					_useripaddress="192.168.0.1";
 				if(_splitstring_1[0]=="192"&&_splitstring_1[1]=="168")
 					_useripaddress="192.168.0.1";

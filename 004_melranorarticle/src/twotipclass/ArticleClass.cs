@@ -120,7 +120,7 @@ namespace melranor.article.twotipclass
 		}
 		else
 		{
-		dva=(DataView)HttpContext.Current.Cache[_selectdatatablename];
+		dva=(DataView)HttpContext.Current.Cache[_selectdatatablename] ?? dva;
 		}
 		_padingname.SetPadingTotalRecords=dva.Count;
 		_padingname.DataSource=dva;
@@ -136,7 +136,7 @@ namespace melranor.article.twotipclass
 		}
 		else
 		{
-		dva=(DataView)HttpContext.Current.Cache[_selectdatatablename];
+		dva=(DataView)HttpContext.Current.Cache[_selectdatatablename] ?? dva;
 		}
 		_padingname.SetPadingTotalRecords=dva.Count;
 		_padingname.DataSource=dva;
@@ -152,7 +152,7 @@ namespace melranor.article.twotipclass
 		}
 		else
 		{
-		dva=(DataView)HttpContext.Current.Cache[_selectdatatablename];
+		dva=(DataView)HttpContext.Current.Cache[_selectdatatablename] ?? dva;
 		}
 		_padingname.DataSource=dva;
 		_padingname.DataBind();		

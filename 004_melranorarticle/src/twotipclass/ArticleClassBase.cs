@@ -20,9 +20,15 @@ namespace melranor.article.twotipclass
 			OleDbConnection OleDbConn = new OleDbConnection(_dbconnstring);
 			OleDbConn.Open();
 			OleDbDataAdapter Adapter = new OleDbDataAdapter(_tempselectstring,OleDbConn);
-			Adapter.Fill(_tempdatatable);
-			Adapter.Dispose();
-			OleDbConn.Close();
+			try
+			{
+				Adapter.Fill(_tempdatatable);
+			}
+			finally
+			{
+				Adapter.Dispose();
+				OleDbConn.Close();
+			}
 		}
 
 
@@ -230,30 +236,36 @@ namespace melranor.article.twotipclass
 			}
 			else
 			{
-				ArticleReader.ArticleBool=true;
-				ArticleReader.ArticleNewsId=Convert.ToInt32(reader["newsid"]);
-				ArticleReader.ArticleTitle=Convert.ToString(reader["title"]);
-				ArticleReader.ArticleContent=Convert.ToString(reader["content"]);
-				ArticleReader.ArticleTypeId=Convert.ToInt32(reader["typeid"]);
-				ArticleReader.ArticleNclassId=Convert.ToInt32(reader["nclassid"]);
-				ArticleReader.ArticleNclassName=Convert.ToString(reader["Nclass"]);
-				ArticleReader.ArticleTypeName=Convert.ToString(reader["typename"]);
-				ArticleReader.ArticleZhuanTiId=Convert.ToInt32(reader["zhuantiid"]);
-				ArticleReader.ArticleAuthor=Convert.ToString(reader["author"]);
-				ArticleReader.ArticleTuiJian=Convert.ToInt32(reader["tjnews"]);
-				ArticleReader.ArticleNfrom=Convert.ToString(reader["Nfrom"]);
-				ArticleReader.ArticleShengHe=Convert.ToInt32(reader["shenghe"]);
-				ArticleReader.ArticleAboutKey=Convert.ToString(reader["about"]);
-				ArticleReader.ArticleHits=Convert.ToInt32(reader["hits"]);
-				ArticleReader.ArticleAddAuthor=Convert.ToString(reader["addauthor"]);
-				ArticleReader.ArticlePicUrl=Convert.ToString(reader["picurl"]);
-				ArticleReader.ArticlePicChk=Convert.ToInt32(reader["picchk"]);
-				ArticleReader.ArticleCheckPeople=Convert.ToString(reader["checkpeople"]);
-				ArticleReader.ArticleDateAndTime=Convert.ToString(reader["dateandtime"]);
-				ArticleReader.ArticleShtml_Y=Convert.ToInt32(reader["shtml_y"]);
-				ArticleReader.ArticleShtmlUrl=Convert.ToString(reader["shtmlurl"]);
-				reader.Close();
-				OleDbConn.Close();
+				try
+				{
+					ArticleReader.ArticleBool=true;
+					ArticleReader.ArticleNewsId=Convert.ToInt32(reader["newsid"]);
+					ArticleReader.ArticleTitle=Convert.ToString(reader["title"]);
+					ArticleReader.ArticleContent=Convert.ToString(reader["content"]);
+					ArticleReader.ArticleTypeId=Convert.ToInt32(reader["typeid"]);
+					ArticleReader.ArticleNclassId=Convert.ToInt32(reader["nclassid"]);
+					ArticleReader.ArticleNclassName=Convert.ToString(reader["Nclass"]);
+					ArticleReader.ArticleTypeName=Convert.ToString(reader["typename"]);
+					ArticleReader.ArticleZhuanTiId=Convert.ToInt32(reader["zhuantiid"]);
+					ArticleReader.ArticleAuthor=Convert.ToString(reader["author"]);
+					ArticleReader.ArticleTuiJian=Convert.ToInt32(reader["tjnews"]);
+					ArticleReader.ArticleNfrom=Convert.ToString(reader["Nfrom"]);
+					ArticleReader.ArticleShengHe=Convert.ToInt32(reader["shenghe"]);
+					ArticleReader.ArticleAboutKey=Convert.ToString(reader["about"]);
+					ArticleReader.ArticleHits=Convert.ToInt32(reader["hits"]);
+					ArticleReader.ArticleAddAuthor=Convert.ToString(reader["addauthor"]);
+					ArticleReader.ArticlePicUrl=Convert.ToString(reader["picurl"]);
+					ArticleReader.ArticlePicChk=Convert.ToInt32(reader["picchk"]);
+					ArticleReader.ArticleCheckPeople=Convert.ToString(reader["checkpeople"]);
+					ArticleReader.ArticleDateAndTime=Convert.ToString(reader["dateandtime"]);
+					ArticleReader.ArticleShtml_Y=Convert.ToInt32(reader["shtml_y"]);
+					ArticleReader.ArticleShtmlUrl=Convert.ToString(reader["shtmlurl"]);
+				}
+				finally
+				{
+					reader.Close();
+					OleDbConn.Close();
+				}
 				//专题的名字要特殊处理
 				if (ArticleReader.ArticleZhuanTiId!=0)
 				{
@@ -306,7 +318,7 @@ namespace melranor.article.twotipclass
 			}
 			if (HttpContext.Current.Request.QueryString["newsid"]!=null)
 			{
-				_select_id=" and typeid="+F_select_filed_from_id(Convert.ToInt32(HttpContext.Current.Request.QueryString["newsid"]),"typeid");
+				_select_id=" and typeid="+F_select_filed_from_id(Convert.ToInt32(HttpContext.Current.Request.QueryString["newsid"]),"typeid").PadLeft(1,'0');
 				_id_Notequals=" and about='"+F_select_filed_from_id(Convert.ToInt32(HttpContext.Current.Request.QueryString["newsid"]),"about").Replace("'","''")+"'";
 			}
 
@@ -532,7 +544,7 @@ namespace melranor.article.twotipclass
 			String _sql_To_Delzhuanti="Delete From zhuanti where zhuantiid="+_zhuanti_select_id+"";
 			OleDbConnection OleDbConn = new OleDbConnection(_dbconnstring);
 			_zhuanti_delete_return=F_select_ZhuanTi_from_id(_zhuanti_select_id);
-			if (_zhuanti_delete_return!="")
+			if (_zhuanti_delete_return!="无")
 			{
 				OleDbConn.Open();
 				_isdoADoOK = UpDataDo(_update_article_setzhuantiid,OleDbConn);

@@ -69,18 +69,24 @@ namespace melranor.article.twotipclass
 		{
 			bool flag = false;
 			_OleDbConn.Open();  //连接数据库
-			OleDbCommand commend = new OleDbCommand(_selectstring,_OleDbConn);
-			OleDbDataReader find = commend.ExecuteReader();
-			if (find.Read() == true)
+			try
 			{
-				flag = false;
+				OleDbCommand commend = new OleDbCommand(_selectstring,_OleDbConn);
+				OleDbDataReader find = commend.ExecuteReader();
+				if (find.Read() == true)
+				{
+					flag = false;
+				}
+				else
+				{
+					flag = true;
+				}
+				find.Close();
 			}
-			else
+			finally
 			{
-				flag = true;
+				_OleDbConn.Close();
 			}
-			find.Close();
-			_OleDbConn.Close();
 			return flag;
 		}
 
@@ -92,9 +98,15 @@ namespace melranor.article.twotipclass
 			OleDbConnection OleDbConn = new OleDbConnection(_dbconnstring);
 			OleDbConn.Open();
 			OleDbDataAdapter Adapter = new OleDbDataAdapter(_tempselectstring,OleDbConn);
-			Adapter.Fill(_tempdataset,_tempdatatablename);
-			Adapter.Dispose();
-			OleDbConn.Close();
+			try
+			{
+				Adapter.Fill(_tempdataset,_tempdatatablename);
+			}
+			finally
+			{
+				Adapter.Dispose();
+				OleDbConn.Close();
+			}
 		}
 
 		/// <summary>

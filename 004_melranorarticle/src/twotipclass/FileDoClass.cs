@@ -25,6 +25,7 @@ namespace melranor.article.twotipclass
         private string _uploadimagetype="";
         private int _getuploadsize=0;
         private string _uploadfilename="";
+        private string _setuploadfilename="";
         /// <summary>
         /// 上传图片高宽度
         /// </summary>
@@ -166,6 +167,7 @@ namespace melranor.article.twotipclass
                     try
                     {
                         Image _image_temp=Image.FromFile(value);
+                        _image_temp.Dispose();
                         _imagesealpic=value;
                     }
                     catch
@@ -255,7 +257,7 @@ namespace melranor.article.twotipclass
         {
             set
             {
-			_uploadfilename=value;
+			_setuploadfilename=value;
             }            
         }
 
@@ -385,7 +387,7 @@ namespace melranor.article.twotipclass
                 }
                 else
                 {
-                    _thumbimage=_image;
+                    _thumbimage=new Bitmap(_image);
                     _width=_thumbimage.Width;
                     _height=_thumbimage.Height;
 
@@ -400,8 +402,10 @@ namespace melranor.article.twotipclass
                     StringFormat _StringFormat=new StringFormat();
                     _StringFormat.FormatFlags=_imagesealfontformatflags;
                     _graphics.DrawString(_imagesealtext,_imagesealfont,_brush,_textLocationX,_textLocationY,_StringFormat);
+                    _brush.Dispose();
+                    _StringFormat.Dispose();
                 }
-                if(_booladdsealpic)
+                if(_booladdsealpic && _imagesealpic!="")
                 {
                     //为图片添加水印图片
 
@@ -655,10 +659,10 @@ namespace melranor.article.twotipclass
 
             for(int i=0;i<_str_types.Length;i++)
             {
-                if(GetUploadFileType(_filenamestring,_str_types[i].Length)==_str_types[i].ToLower())
+                if(_filenamestring.ToLower().EndsWith("."+_str_types[i].ToLower()))
                     {
                          _temp_checkresult=true;
-                        _uploadimagetype=GetUploadFileType(_postedFile.FileName,_postedFile.FileName.Length-_postedFile.FileName.LastIndexOf("."));
+                        _uploadimagetype="."+_str_types[i].ToLower();
 
                         break;
                     }
@@ -675,6 +679,7 @@ namespace melranor.article.twotipclass
                 {
                     _temp_checkresult=true;
                     _getuploadsize=_postedFile.ContentLength;
+                    _uploadfilename=_setuploadfilename;
                     if(_uploadfilename==""||_uploadfilename==null)
                     {
                         _uploadfilename=tempstringclass.RandomFileName(1000);

@@ -118,7 +118,7 @@ namespace melranor.article.twotipclass
         /// <param name="intnum">随机数数值大小</param>
         public string Randomstring(int intnum)
         {
-            System.Random _randomnumber=new Random(unchecked((int)DateTime.Now.Ticks));
+            System.Random _randomnumber=new Random(Guid.NewGuid().GetHashCode());
             if(intnum>1)
                 return _randomnumber.Next(intnum).ToString();
             else

@@ -34,17 +34,23 @@ namespace melranor.article.twotipclass
       
             //建立数据连接
             _temp_conn.Open();
-            OleDbDataReader _applicationdatareader=_temp_OleDbCommand.ExecuteReader();
-            if(_applicationdatareader.Read())
+            try
             {
-            for(int i=0;i<_applicationkeyvalue.Length;i++)
+                OleDbDataReader _applicationdatareader=_temp_OleDbCommand.ExecuteReader();
+                if(_applicationdatareader.Read())
                 {
-                    HttpContext.Current.Application[_applicationkeyvalue[i]]=_applicationdatareader[_applicationkeyvalue[i]];
+                for(int i=0;i<_applicationkeyvalue.Length;i++)
+                    {
+                        HttpContext.Current.Application[_applicationkeyvalue[i]]=_applicationdatareader[_applicationkeyvalue[i]];
 
+                    }
                 }
+                _applicationdatareader.Close();
             }
-            _applicationdatareader.Close();
-            _temp_conn.Close(); 
+            finally
+            {
+                _temp_conn.Close(); 
+            }
         }
 
         /// <summary>

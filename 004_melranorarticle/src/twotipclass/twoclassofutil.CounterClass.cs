@@ -69,7 +69,7 @@ namespace melranor.article.twotipclass
 			{
 				strSql="UPDATE counters set datee ='"+DateTime.Today+"',yesterday =" 
 					+TCounterInfo.TodayCount+", bmonth="+TCounterInfo.ThisMonthCount
-					+",out_today = 0,inside_today=0,MONTHe=0,TODAY=0 where id=1";
+					+",out_today = 0,inside_today=0,MONTHe=0,TODAY=0 where id=1 and datee<>'"+DateTime.Today+"'";
 				TCounterInfo.OutTodayCount=0;
 				TCounterInfo.InsideTodayCount=0;
 				TCounterInfo.YesterdayCount=TCounterInfo.TodayCount;
@@ -91,7 +91,7 @@ namespace melranor.article.twotipclass
 				if (Convert.ToString(TCounterInfo.TodayDateTime.Day) != Convert.ToString(DateTime.Today.Day))
 				{
 					strSql="UPDATE counters set datee ='"+DateTime.Today+"',yesterday =" 
-						+TCounterInfo.TodayCount+",out_today = 0,inside_today=0,TODAY=0 where id=1"; 
+						+TCounterInfo.TodayCount+",out_today = 0,inside_today=0,TODAY=0 where id=1 and datee<>'"+DateTime.Today+"'"; 
 					TCounterInfo.OutTodayCount=0;
 					TCounterInfo.InsideTodayCount=0;
 					TCounterInfo.YesterdayCount=TCounterInfo.TodayCount;
