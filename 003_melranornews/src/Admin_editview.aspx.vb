@@ -38,7 +38,7 @@ Public Class Admin_editview
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If Session("KEY") <> "super" And Session("KEY") <> "check" And Session("KEY") <> "normal" Then Response.Redirect("article_save.aspx?action=nologin") : Exit Sub
-        If CDbl(Request.Cookies("UserInfo").Values("Upload_Level")) <> 1 Then Response.Redirect("article_save.aspx?action=nologin") : Exit Sub
+        If CDbl(Session("Upload_Level")) <> 1 Then Response.Redirect("article_save.aspx?action=nologin") : Exit Sub
         AddHandler Flashhtmledit1.EditorHTMLSaved, AddressOf Me.OnEditorHTMLSaved
         Dim xp As iArticleClass = HowToUsingMelranor.iArticleClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
         xp.SetDBConnstring = ConfigurationSettings.AppSettings("ConnstringA")
@@ -137,9 +137,9 @@ Public Class Admin_editview
         oIS.SetLogXmlSchema = ConfigurationSettings.AppSettings("logxsd")
         oIS.SetLogXmlDocument = ConfigurationSettings.AppSettings("logxml")
         If (sdc.AddArticle_Record(addInfo, sh, melranor.article.twotipclass.DoArticleType.EditNews)) Then
-            oIS.Log_Add_cache("文章编辑", Session("trueName"), txttitle.Text + "（栏目：" + typeid.SelectedItem.Text + "）", Request.UserHostAddress)
+            oIS.Log_Add_cache("文章编辑", Session("trueName"), addInfo.ArticleTitle + "（栏目：" + typeid.Items.FindByValue(Request.Params.Item("typeid")).Text + "）", Request.UserHostAddress)
             oIS.SetLogXmlDocument = ConfigurationSettings.AppSettings("eventxml")
-            oIS.Log_Add_cache("文章编辑", Session("trueName"), txttitle.Text + "（栏目：" + typeid.SelectedItem.Text + "）", Request.UserHostAddress)
+            oIS.Log_Add_cache("文章编辑", Session("trueName"), addInfo.ArticleTitle + "（栏目：" + typeid.Items.FindByValue(Request.Params.Item("typeid")).Text + "）", Request.UserHostAddress)
             Response.Redirect("article_save.aspx?action=edit")
         Else
             Response.Redirect("article_save.aspx?action=error")

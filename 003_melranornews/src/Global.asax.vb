@@ -65,6 +65,7 @@ Public Class flashGlobal
         user_v_state = "false"
 
         Application.UnLock()
+        Application_BeginRequest(sender, e)
     End Sub
 
     Sub Application_BeginRequest(ByVal sender As Object, ByVal e As EventArgs)

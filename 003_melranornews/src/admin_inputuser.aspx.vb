@@ -203,7 +203,7 @@ Inherits System.Web.UI.Page
 
             ' The message is sent in the URL whether the add succeeded or failed, so it shows
             ' after the page reloads.
-            Response.Redirect("admin_inputuser.aspx?message=" & m_in_cg)
+            Response.Redirect("admin_inputuser.aspx?message=" & Server.UrlEncode(m_in_cg))
         End If
     End Sub
 
@@ -246,7 +246,7 @@ Inherits System.Web.UI.Page
                 m_in_cg = "编辑用户组 '" & username.Text & "' 不成功！请检查输入的内容是否合法！"
             End If
 
-            Response.Redirect("admin_inputuser.aspx?message=" & m_in_cg)
+            Response.Redirect("admin_inputuser.aspx?message=" & Server.UrlEncode(m_in_cg))
         End If
     End Sub
 

@@ -34,7 +34,7 @@ Public Class admin_manage
         addzhuanti_error = Request.QueryString("message")
 
         If addzhuanti_error <> "" Then
-            addzhuanti_error_message.Text = addzhuanti_error
+            addzhuanti_error_message.Text = Server.HtmlEncode(addzhuanti_error)
         End If
 
 
@@ -75,10 +75,10 @@ Public Class admin_manage
 
                 Else
                     return_type.NavigateUrl = "admin_manage.aspx?nclassid=" & nclassid & "&select_name=" & select_name
-                    return_title.Text = select_name
+                    return_title.Text = Server.HtmlEncode(select_name)
                 End If
             Else
-                return_type.Text = select_name
+                return_type.Text = Server.HtmlEncode(select_name)
                 return_type.NavigateUrl = "admin_manage.aspx?nclassid=" & Request.QueryString("nclassid") & "&select_name=" & select_name
                 return_title.Text = " 所有文章 "
                 si = si & "_nclassid_" & Request.QueryString("nclassid")
@@ -92,10 +92,10 @@ Public Class admin_manage
 
                 Else
                     return_type.NavigateUrl = "admin_manage.aspx?typeid=" & typeid & "&select_name=" & select_name
-                    return_title.Text = select_name
+                    return_title.Text = Server.HtmlEncode(select_name)
                 End If
             Else
-                return_type.Text = select_name
+                return_type.Text = Server.HtmlEncode(select_name)
                 return_type.NavigateUrl = "admin_manage.aspx?typeid=" & Request.QueryString("typeid") & "&select_name=" & select_name
                 return_title.Text = " 所有文章 "
                 si = si & "_typeid_" & Request.QueryString("typeid")
@@ -109,7 +109,7 @@ Public Class admin_manage
         If classification <> "" And sys_name <> "" Then
             return_type.Text = "专题文章"
             return_type.NavigateUrl = "zhuantilist.aspx"
-            return_title.Text = sys_name
+            return_title.Text = Server.HtmlEncode(sys_name)
             If typeid Then
                 si = "article_zhuantiid_" & classification & "_typeid=" & typeid
                 sql_key = " and zhuantiid=" & CLng(Val(classification)) & " and typeid=" & typeid
@@ -152,7 +152,7 @@ Public Class admin_manage
                 sql_key = sql_key & " and (author like '%" & likekey & "%')"
             End If
             return_type.Text = "检索范围"
-            return_title.Text = Request.QueryString("searchtypeway") & " <IMG height=""9"" src=""../images/dot.gif""> " & select_name & " <IMG height=""9"" src=""../images/dot.gif""> 检索词：" & key
+            return_title.Text = Server.HtmlEncode(Request.QueryString("searchtypeway")) & " <IMG height=""9"" src=""../images/dot.gif""> " & Server.HtmlEncode(select_name) & " <IMG height=""9"" src=""../images/dot.gif""> 检索词：" & key
             si = "search"
             sql_value = "SELECT newsid,title,author,dateandtime,typeid,nclassid, shtmlurl, shtml_y FROM article where shenghe=" & shenghe & sql_key & " order by dateandtime desc,newsid asc"
         Else

@@ -233,9 +233,9 @@ Public Class admin_sort_next
 
         End If
 
-        ' The redirect reloads this page with the outcome in the query string, and Page_Load then
-        ' shows it. Using "&" assumes the current URL already carries nclassid.
-        Response.Redirect(Request.Url.ToString & "&message=" & messages)
+        ' The redirect reloads this page for the same parent category with the outcome in the query
+        ' string, and Page_Load then shows it.
+        Response.Redirect(Request.Path & "?nclassid=" & Request.QueryString("nclassid") & "&nclass=" & Server.UrlEncode(Request.QueryString("nclass")) & "&message=" & Server.UrlEncode(messages))
 
 
     End Sub
@@ -268,7 +268,7 @@ Public Class admin_sort_next
             messages = "删除序号为" & myinttype & "的栏目失败，请重新删除！"
         End If
 
-        Response.Redirect(Request.Url.ToString & "&message=" & messages)
+        Response.Redirect(Request.Path & "?nclassid=" & Request.QueryString("nclassid") & "&nclass=" & Server.UrlEncode(Request.QueryString("nclass")) & "&message=" & Server.UrlEncode(messages))
 
     End Sub
 
@@ -297,7 +297,7 @@ Public Class admin_sort_next
             messages = "删除序号为：" & myints & "，栏目名为：" & deltypename.Text & " 的栏目失败，请重新删除！"
         End If
 
-        Response.Redirect(Request.Url.ToString & "&message=" & messages)
+        Response.Redirect(Request.Path & "?nclassid=" & Request.QueryString("nclassid") & "&nclass=" & Server.UrlEncode(Request.QueryString("nclass")) & "&message=" & Server.UrlEncode(messages))
 
     End Sub
 
@@ -349,7 +349,7 @@ Public Class admin_sort_next
         End If
 
         ' The message can hold "<BR>", which is the only markup Page_Load lets through unencoded.
-        Response.Redirect(Request.Url.ToString & "&message=" & messages)
+        Response.Redirect(Request.Path & "?nclassid=" & Request.QueryString("nclassid") & "&nclass=" & Server.UrlEncode(Request.QueryString("nclass")) & "&message=" & Server.UrlEncode(messages))
 
     End Sub
 End Class

@@ -67,7 +67,7 @@ Public Class admin_systemman
             Dim _itemfiled(4) As String
             _itemfiled(0) = "UserName"
             _itemfiled(1) = "trueName"
-            _itemfiled(2) = "PassWd"
+            _itemfiled(2) = ""
             _itemfiled(3) = "OsKey"
             _itemfiled(4) = "TypeSelect"
             .PadingColumnItemFiled = _itemfiled
@@ -120,7 +120,7 @@ Public Class admin_systemman
         Dim _dv1_RowIndex As Integer = dv1.Find(mycodeid)
         Me.addusername.Text = dv1.Item(_dv1_RowIndex).Row("username")
         Me.addtruename.Text = dv1.Item(_dv1_RowIndex).Row("truename")
-        Me.addpassword.Text = dv1.Item(_dv1_RowIndex).Row("passwd")
+        Me.addpassword.Text = ""
         Me.editid.Text = mycodeid
 
         Me.error_message.Text = "目前您的操作：编辑管理员" & Server.HtmlEncode(Convert.ToString(dv1.Item(_dv1_RowIndex).Row("username"))) & "的信息！"
@@ -162,7 +162,7 @@ Public Class admin_systemman
         Else
             _systemtag = "删除管理员失败，请重新删除！"
         End If
-        Response.Redirect("admin_systemman.aspx?message=" & _systemtag)
+        Response.Redirect("admin_systemman.aspx?message=" & Server.UrlEncode(_systemtag))
 
     End Sub
 
@@ -179,15 +179,16 @@ Public Class admin_systemman
         End If
         Dim _sqlselect As String
         Dim _sqlquery As String
+        Dim _passwdhash As String = HowToUsingMelranor.iStringClass(System.Configuration.ConfigurationSettings.AppSettings("AssemblyFilePath")).md5_screat_string(_addpassword)
         If Me.add_user_button.Text = "增加新管理员" Then
             _sqlselect = "SELECT * FROM ArticleAdmin where username='" & SqlText(_addusername) & "'"
             '增加新管理员
             _sqlquery = "Insert into ArticleAdmin (Username,Truename,Passwd,typeselect,oskey,M_id) values " & _
-            "('" & SqlText(_addusername) & "','" & SqlText(_addtruename) & "','" & SqlText(_addpassword) & "','" & SqlText(_user_manage_D) & "','" & SqlText(_user_power_D) & "'," & _m_id & ")"
+            "('" & SqlText(_addusername) & "','" & SqlText(_addtruename) & "','" & _passwdhash & "','" & SqlText(_user_manage_D) & "','" & SqlText(_user_power_D) & "'," & _m_id & ")"
         ElseIf Me.add_user_button.Text = "编辑管理员信息" Then
             Dim _deeditid As Integer = editid.Text
             _sqlselect = "SELECT * FROM ArticleAdmin where username='" & SqlText(_addusername) & "' and id <> " & _deeditid & " "
-            _sqlquery = "UPDATE ArticleAdmin set Username = '" & SqlText(_addusername) & "',Truename='" & SqlText(_addtruename) & "',Passwd='" & SqlText(_addpassword) & "',typeselect='" & SqlText(_user_manage_D) & "',oskey='" & SqlText(_user_power_D) & "',M_id=" & _m_id & " WHERE id = " & _deeditid & ""
+            _sqlquery = "UPDATE ArticleAdmin set Username = '" & SqlText(_addusername) & "',Truename='" & SqlText(_addtruename) & "'" & If(_addpassword = "", "", ",Passwd='" & _passwdhash & "'") & ",typeselect='" & SqlText(_user_manage_D) & "',oskey='" & SqlText(_user_power_D) & "',M_id=" & _m_id & " WHERE id = " & _deeditid & ""
         End If
 
         Dim objArticleClass As twotipclass.iArticleClass = twotipclass.HowToUsingMelranor.iArticleClass(System.Configuration.ConfigurationSettings.AppSettings("AssemblyFilePath"))
@@ -204,7 +205,7 @@ Public Class admin_systemman
         Else
             _systemtag = Me.add_user_button.Text & _addusername & "失败，请重新修改！"
         End If
-        Response.Redirect("admin_systemman.aspx?message=" & _systemtag)
+        Response.Redirect("admin_systemman.aspx?message=" & Server.UrlEncode(_systemtag))
 
     End Sub
 

@@ -37,7 +37,7 @@ Public Class admin_zhuanti
 
         Dim error_message As String = Request.QueryString("message")
         If error_message <> "" Then
-            addzhuanti_error_message.Text = error_message
+            addzhuanti_error_message.Text = Server.HtmlEncode(error_message)
         End If
 
 
@@ -104,7 +104,7 @@ Public Class admin_zhuanti
         Else
             message = "增加专题失败，请重新"
         End If
-        Response.Redirect("admin_zhuanti.aspx?message=" & message)
+        Response.Redirect("admin_zhuanti.aspx?message=" & Server.UrlEncode(message))
 
     End Sub
 
@@ -158,7 +158,7 @@ Public Class admin_zhuanti
             action_message = "删除专题…" & zhuanti_name & "…失败，请重新删除！"
 
         End If
-        Response.Redirect("admin_zhuanti.aspx?message=" & action_message)
+        Response.Redirect("admin_zhuanti.aspx?message=" & Server.UrlEncode(action_message))
 
 
     End Sub
@@ -201,7 +201,7 @@ Public Class admin_zhuanti
 
         End If
 
-        Response.Redirect("admin_zhuanti.aspx?message=" & message)
+        Response.Redirect("admin_zhuanti.aspx?message=" & Server.UrlEncode(message))
 
     End Sub
 

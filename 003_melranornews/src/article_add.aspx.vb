@@ -16,7 +16,7 @@ Public Class article_add
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If Session("KEY") <> "super" And Session("KEY") <> "check" And Session("KEY") <> "normal" Then Response.Redirect("article_save.aspx?action=nologin") : Exit Sub
-        If CDbl(Request.Cookies("UserInfo").Values("Upload_Level")) <> 1 Then Response.Redirect("article_save.aspx?action=nologin") : Exit Sub
+        If CDbl(Session("Upload_Level")) <> 1 Then Response.Redirect("article_save.aspx?action=nologin") : Exit Sub
         If Not IsPostBack Then
             Dim xp As iArticleClass = HowToUsingMelranor.iArticleClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
             xp.SetDBConnstring = ConfigurationSettings.AppSettings("ConnstringA")

@@ -60,7 +60,7 @@ Public Class article_listview
             Response.Redirect("js/error.htm", True)
         Else
 
-            If av.ArticleShtml_Y = 1 And av.ArticleShtmlUrl <> "" Then
+            If av.ArticleShtml_Y = 1 And av.ArticleShtmlUrl <> "" AndAlso System.IO.File.Exists(System.Configuration.ConfigurationSettings.AppSettings.Item("html_write") + av.ArticleShtmlUrl) Then
 
                 Dim htmlreadpath As String
 
@@ -72,12 +72,12 @@ Public Class article_listview
             Else
 
                 If av.ArticleZhuanTiName <> "无" Then
-                    return_zhuanti.NavigateUrl = "fenye.aspx?zhuantiid=" & CStr(av.ArticleZhuanTiId) & "&zhuantiname=" & av.ArticleZhuanTiName
+                    return_zhuanti.NavigateUrl = "fenye.aspx?zhuantiid=" & CStr(av.ArticleZhuanTiId) & "&zhuantiname=" & Server.UrlEncode(av.ArticleZhuanTiName)
                 End If
                 return_zhuanti.Text = Server.HtmlEncode(av.ArticleZhuanTiName)
                 return_type.Text = Server.HtmlEncode(av.ArticleTypeName)
                 If av.ArticleTypeId <> 0 Then
-                    return_type.NavigateUrl = "fenye.aspx?typeid=" & CStr(av.ArticleTypeId) & "&select_name=" & av.ArticleTypeName
+                    return_type.NavigateUrl = "fenye.aspx?typeid=" & CStr(av.ArticleTypeId) & "&select_name=" & Server.UrlEncode(av.ArticleTypeName)
                 End If
                 istc = twotipclass.HowToUsingMelranor.iStringClass(System.Configuration.ConfigurationSettings.AppSettings.Item("AssemblyFilePath"))
                 return_title.Text = Server.HtmlEncode(istc.GetWordTrueLength(av.ArticleTitle, 24))

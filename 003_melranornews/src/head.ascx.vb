@@ -43,9 +43,9 @@ Public MustInherit Class head
         If _class = "" Then
             js = ""
         Else
-            js = "&" & _class & "&select_name=" & _class_name
+            js = "&" & _class & "&select_name=" & Server.UrlEncode(_class_name)
         End If
-        _path = "fenye.aspx?key=" & key & "&searchtype=" & [type] & "&searchtypeway=" & type_name & js
+        _path = "fenye.aspx?key=" & Server.UrlEncode(key) & "&searchtype=" & [type] & "&searchtypeway=" & Server.UrlEncode(type_name) & js
         Response.Redirect(_path)
     End Sub
 End Class

@@ -32,7 +32,7 @@ Public Class article_admin_index
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        If Session("admin_login_count") > 3 Then
+        If Cache("admin_login_count" & username.Text) > 3 Then
             hide_error_message.Visible = True
             error_message.Text = "未登陆成功，登陆暂时封锁"
             login_button.Enabled = False
@@ -47,7 +47,7 @@ Public Class article_admin_index
     End Sub
 
     Private Sub login_button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles login_button.Click
-
+        If Not login_button.Enabled Then Exit Sub
         Dim iuser As iUserClass = HowToUsingMelranor.iUserClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
         iuser.SetDBConnstring = ConfigurationSettings.AppSettings("ConnstringA")
         Dim ruser As AdminUserInfo = iuser.CheckAdminUserLogin(username.Text, password.Text)
@@ -58,6 +58,7 @@ Public Class article_admin_index
             Session("KEY") = ruser.OsKey
             Session("M_id") = ruser.M_id
             Session("typeselect") = ruser.TypeSelect
+            Session("Upload_Level") = 1
 
 
             'FormsAuthentication:
@@ -79,8 +80,8 @@ Public Class article_admin_index
             Response.Redirect("admin_first.aspx")
         Else
             hide_error_message.Visible = True
-            Session("admin_login_count") = Session("admin_login_count") + 1
-            If Session("admin_login_count") < 4 Then
+            Cache.Insert("admin_login_count" & username.Text, Cache("admin_login_count" & username.Text) + 1, Nothing, Caching.Cache.NoAbsoluteExpiration, TimeSpan.FromMinutes(Session.Timeout))
+            If Cache("admin_login_count" & username.Text) < 4 Then
                 error_message.Text = "请检查您的帐号和密码是否正确，注意区分字符大小写"
             Else
                 error_message.Text = "你已经三次未登陆成功，登陆暂时封锁"

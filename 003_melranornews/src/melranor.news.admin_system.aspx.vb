@@ -135,22 +135,24 @@ Public Class admin_system
 
         End If
 
-        ' These assignments run whether or not the update succeeded. Application values hold the
-        ' raw form strings, while the database gets the converted integers.
-        Application("copyright") = Request.Form("copyright")
-        Application("WebTitle") = Request.Form("WebTitle")
-        Application("addreadme") = Request.Form("addreadme")
-        Application("weburl") = Trim(Request.Form("weburl"))
-        Application("htmlurl") = Request.Form("htmlurl")
-        Application("webmastermail") = Request.Form("webmastermail")
-        Application("EmailFlag") = Request.Form("EmailFlag")
-        Application("SMTPServer") = Request.Form("SMTPServer")
-        Application("opentime") = Request.Form("opentime")
-        Application("badword") = Request.Form("badword")
-        Application("uploadFlag") = Request.Form("uploadFlag")
-        Application("iflockip") = Request.Form("iflockip")
-        Application("interipstar") = Request.Form("ipstart")
-        Application("interipend") = Request.Form("ipend")
+        ' The application values change only with a saved update. They hold the raw form strings,
+        ' while the database gets the converted integers.
+        If blogsuc = True Then
+            Application("copyright") = Request.Form("copyright")
+            Application("WebTitle") = Request.Form("WebTitle")
+            Application("addreadme") = Request.Form("addreadme")
+            Application("weburl") = Trim(Request.Form("weburl"))
+            Application("htmlurl") = Request.Form("htmlurl")
+            Application("webmastermail") = Request.Form("webmastermail")
+            Application("EmailFlag") = Request.Form("EmailFlag")
+            Application("SMTPServer") = Request.Form("SMTPServer")
+            Application("opentime") = Request.Form("opentime")
+            Application("badword") = Request.Form("badword")
+            Application("uploadFlag") = Request.Form("uploadFlag")
+            Application("iflockip") = Request.Form("iflockip")
+            Application("interipstar") = Request.Form("ipstart")
+            Application("interipend") = Request.Form("ipend")
+        End If
         ' The message goes back to this page, and Page_Load shows it.
         Response.Redirect("admin_system.aspx?message=" & message)
     End Sub

@@ -50,11 +50,11 @@ Public Class sendemail
     End Sub
 
     Private Sub send_button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles send_button.Click
-
+        If Not IsValid Then Exit Sub
         Dim myMail As New System.Web.Mail.MailMessage
         myMail.From = Application("webmastermail")
         myMail.To = TextBox_receive_email.Text
-        myMail.Subject = "你的朋友" + TextBox_send_name.Text + "给你推荐的文章：" + _temptitle
+        myMail.Subject = Replace(Replace("你的朋友" + TextBox_send_name.Text + "给你推荐的文章：" + _temptitle, vbCr, ""), vbLf, "")
         myMail.Body = TextBox_receive_name.Text + "你好！" + Chr(13) + Chr(10) + _
                      Chr(13) + Chr(10) + "给你推荐一篇文章，请看看！ " + Chr(13) + Chr(10) + _
                      "文章题目为：" + _temptitle + Chr(13) + Chr(10) + _

@@ -35,7 +35,7 @@ Public Class upload
         Dim userclass As iUserClass = HowToUsingMelranor.iUserClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
         userclass.SetDBConnstring = ConfigurationSettings.AppSettings("ConnstringB")
         If userclass.GetUserLoginCheck = False Then Response.Redirect("filenotfound.aspx")
-        If CDbl(Request.Cookies("UserInfo").Values("Upload_Level")) <> 1 Then
+        If CDbl(Session("Upload_Level")) <> 1 Then
             Response.Redirect("filenotfound.aspx")
         Else
             'sys check code

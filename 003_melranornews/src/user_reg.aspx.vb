@@ -53,7 +53,7 @@ Public Class user_reg
     End Sub
 
     Private Sub btnReg_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReg.Click
-
+        If Not IsValid Then Exit Sub
         Dim UsersUserName As String = Request.Form("UsersName") '得到Usersid
         Dim UsersPassWord As String = Request.Form("UsersPwd")
         Dim UserQuesion As String = Request.Form("passwordquestion")

@@ -41,7 +41,7 @@ Public Class userlogin
 #End Region
     '判断作者是否登陆成功，若是登陆成功则关闭登陆页面，显示相应登陆结果
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        If CInt(Session("login_count")) > 3 Then
+        If CInt(Cache("login_count" & username.Text)) > 3 Then
             hide_error_message.Visible = True
             error_message.Text = "未登陆成功，登陆暂时封锁"
             login_button.Enabled = False
@@ -58,6 +58,7 @@ Public Class userlogin
     End Sub
 
     Private Sub login_button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles login_button.Click
+        If Not login_button.Enabled Then Exit Sub
         Dim iuser As iUserClass
         Dim chkinfo As CheckUserState
         iuser = HowToUsingMelranor.iUserClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
@@ -77,6 +78,7 @@ Public Class userlogin
                 NUser.Values("ShengHe_Level") = chkinfo.ShengHe_Level
                 NUser.Values("MonthePlan_level") = chkinfo.MonthePlan_level
                 Response.Cookies.Add(NUser)
+                Session("Upload_Level") = chkinfo.Upload_Level
                 Panellogin.Visible = False
                 Panelloginresult.Visible = True
                 Labelloginreadme.Text = "请您遵守本站的约定，并合理的使用你的权限！"
@@ -88,8 +90,8 @@ Public Class userlogin
             End If
         Else
             hide_error_message.Visible = True
-            Session("login_count") = CInt(Session("login_count")) + 1
-            If CInt(Session("login_count")) < 4 Then
+            Cache.Insert("login_count" & username.Text, CInt(Cache("login_count" & username.Text)) + 1, Nothing, Caching.Cache.NoAbsoluteExpiration, TimeSpan.FromMinutes(Session.Timeout))
+            If CInt(Cache("login_count" & username.Text)) < 4 Then
                 error_message.Text = "请检查您的帐号和密码是否正确，注意区分字符大小写"
             Else
                 error_message.Text = "你已经三次未登陆成功，登陆暂时封锁"

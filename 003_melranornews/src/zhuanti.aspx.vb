@@ -39,7 +39,7 @@ Public Class zhuanti
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim tempurl As String = Request.QueryString("message")
         If tempurl <> "" Then
-            addzhuanti_error_message.Text = tempurl
+            addzhuanti_error_message.Text = Server.HtmlEncode(tempurl)
         End If
         
         return_type.Text = "专题文章 "

@@ -37,14 +37,18 @@ Public Class AdminArticleTests
         b.Get(site.Url("admin/admin_logout.aspx"))
         b.Get(site.Url("admin/admin_first.aspx"))
         Assert.EndsWith("/admin/index.aspx", b.LastUrl)
+        AdminLogIn(site, b, "admin", "")
+        Assert.EndsWith("/admin/index.aspx", b.LastUrl)
 
-        Dim wrong As New Browser()
+        site.Sql("INSERT INTO ArticleAdmin (UserName, TrueName, PassWD, OsKey) VALUES ('guarded', '守', '21232F297A57A5A743894A0E4A801FC3', 'normal');")
         For i As Integer = 1 To 3
-            Assert.Contains("请检查您的帐号和密码是否正确", AdminLogIn(site, wrong, "admin", "bad"))
+            Assert.Contains("请检查您的帐号和密码是否正确", AdminLogIn(site, New Browser(), "guarded", "bad"))
         Next
-        html = AdminLogIn(site, wrong, "admin", "bad")
+        html = AdminLogIn(site, New Browser(), "guarded", "bad")
         Assert.Contains("登陆暂时封锁", html)
         Assert.Matches("name=""login_button""[^>]*disabled", html)
+        html = AdminLogIn(site, New Browser(), "guarded", "admin")
+        Assert.Contains("登陆暂时封锁", html)
     End Sub
 
     <Fact>
@@ -91,15 +95,18 @@ Public Class AdminArticleTests
     <Fact>
     Public Sub Edit_ChangesTheArticleShownOnListView()
         Dim id As Integer = site.AddArticle("编辑前", True)
+        site.Sql("INSERT OR IGNORE INTO type (typeid,type,nclassid) VALUES (2,'国际',1);")
         Dim b As Browser = Admin()
+        b.Cookies.Add(New Net.Cookie("UserInfo", "", "/", "127.0.0.1") With {.Expired = True})
         b.Get(site.Url("admin/Admin_editview.aspx?newsid=" & id))
         Assert.Contains("value=""编辑前""", b.Html)
         Assert.Contains("Button_repub", b.Html)
         Dim html As String = Save(b, New Dictionary(Of String, String) From {
-            {"txttitle", "编辑后"}, {"typeid", "typeid=1"}, {"zhuantiid", "0"}, {"article_author", "改者"},
+            {"txttitle", "编辑后"}, {"typeid", "typeid=2"}, {"zhuantiid", "0"}, {"article_author", "改者"},
             {"article_comefrom", "本站"}, {"about_word", "k"}, {"picurl", ""}, {"article_shenghe", "on"}, {"HTMLContent", "<p>改过的正文</p>"}})
         Assert.Contains("文章修改成功", html)
         Assert.Equal("1", site.Sql("SELECT count(*) FROM article WHERE title IN ('编辑前','编辑后')"))
+        Assert.Contains("编辑后（栏目：", File.ReadAllText(Path.Combine(site.WebRoot, "xml/event.xml")))
         html = New Browser().Get(site.Url("listview.aspx?newsid=" & id))
         Assert.Contains(">编辑后<", html)
         Assert.Contains("<p>改过的正文</p>", html)

@@ -26,6 +26,7 @@ Public Class AdminSiteTests
         Dim b As Browser = Admin()
         b.Get(site.Url("admin/admin_zhuanti.aspx"))
         Assert.Contains("增加专题…科技专题…成功", b.PostBack(Fields("add_zhuanti_name", "科技专题", "add_zhuanti", "增加专题")))
+        Assert.Contains("增加专题…A&amp;B+C…成功", b.PostBack(Fields("add_zhuanti_name", "A&B+C", "add_zhuanti", "增加专题")))
         Dim id As String = site.Sql("SELECT zhuantiid FROM zhuanti WHERE zhuantiname='科技专题'")
         Dim article As Integer = site.AddArticle("专题里的文章", True)
         site.Sql("UPDATE article SET zhuantiid=" & id & " WHERE newsid=" & article)
@@ -54,7 +55,11 @@ Public Class AdminSiteTests
         b.ClickInRow(">运动<", "删除")
         Assert.Contains("栏目名为：运动 的栏目成功", b.PostBack(Fields("Button_delarticle", "删除栏目下的文章")))
         b.ClickInRow(">运动<", "删除")
-        Assert.Contains("删除序号为" & typeid & "的栏目成功", b.PostBack(Fields("Button_deltype", "删除栏目")))
+        Dim html As String = b.PostBack(Fields("Button_deltype", "删除栏目"))
+        Assert.Contains("删除序号为" & typeid & "的栏目成功", html)
+        Assert.DoesNotContain("的栏目失败", html)
+        Assert.Contains("增加栏目…R&amp;B #1…成功", b.PostBack(Fields("add_sort_name", "R&B #1", "add_sort_button", "增加栏目")))
+        Assert.Contains("nclass=新闻中心&message=", b.LastUrl)
         Assert.Equal("0|0", site.Sql("SELECT count(*), (SELECT count(*) FROM article WHERE newsid=" & article & ") FROM type WHERE typeid=" & typeid))
     End Sub
 
@@ -63,6 +68,8 @@ Public Class AdminSiteTests
         Dim b As Browser = Admin()
         b.Get(site.Url("admin/admin_inputuser.aspx"))
         Assert.Contains("增加新用户组 &#39;编辑组&#39; 成功", b.PostBack(Fields("usergroupname", "编辑组", "htmllevel", "1", "uploadlevel", "0", "shenghelevel", "1", "montheplanlevel", "0", "addusergroup", "增加用户组")))
+        b.Get(site.Url("admin/admin_inputuser.aspx"))
+        Assert.Contains("增加新用户组 &#39;R&amp;D #2&#39; 成功", b.PostBack(Fields("usergroupname", "R&D #2", "htmllevel", "1", "uploadlevel", "0", "shenghelevel", "1", "montheplanlevel", "0", "addusergroup", "增加用户组")))
         Dim id As String = site.Sql("SELECT UserGroupId FROM UserGroup WHERE UserGroup='编辑组'")
         Assert.Contains("admin_GroupUser.aspx?UserGroupId=" & id & "&amp;UserGroup=编辑组", b.Html)
         b.ClickInRow(">编辑组<", "编辑")
@@ -97,10 +104,16 @@ Public Class AdminSiteTests
         Dim add As Dictionary(Of String, String) = Fields("addusername", "editor", "addtruename", "小编", "addpassword", "pw1", "user_power_D", "normal", "user_manage_D", "", "add_user_button", "增加新管理员")
         Assert.Contains("增加新管理员editor成功", b.PostBack(add))
         Assert.Contains("增加新管理员editor失败", b.PostBack(add))
+        Assert.Equal("1|6E6FDF956D04289354DCF1619E28FE77", site.Sql("SELECT count(*),PassWD FROM ArticleAdmin WHERE UserName='editor'"))
         b.ClickInRow(">editor<", "编辑")
         Assert.Contains("value=""编辑管理员信息""", b.Html)
-        Assert.Contains("编辑管理员信息editor成功", b.PostBack(Fields("addusername", "editor", "addtruename", "小编二", "addpassword", "pw2", "user_power_D", "normal", "user_manage_D", "", "add_user_button", "编辑管理员信息")))
-        Assert.Equal("1|小编二|pw2|normal", site.Sql("SELECT count(*),TrueName,PassWD,OsKey FROM ArticleAdmin WHERE UserName='editor'"))
+        Assert.DoesNotContain("pw1", b.Html)
+        Assert.DoesNotContain("6E6FDF956D04289354DCF1619E28FE77", b.Html)
+        Assert.Contains("编辑管理员信息editor成功", b.PostBack(Fields("addusername", "editor", "addtruename", "小编二", "addpassword", "", "user_power_D", "normal", "user_manage_D", "", "add_user_button", "编辑管理员信息")))
+        Assert.Equal("1|小编二|normal", site.Sql("SELECT count(*),TrueName,OsKey FROM ArticleAdmin WHERE UserName='editor'"))
+        Assert.EndsWith("/admin/admin_first.aspx", Admin("editor", "pw1").LastUrl)
+        b.ClickInRow(">editor<", "编辑")
+        b.PostBack(Fields("addusername", "editor", "addtruename", "小编二", "addpassword", "pw2", "user_power_D", "normal", "user_manage_D", "", "add_user_button", "编辑管理员信息"))
 
         Dim normal As Browser = Admin("editor", "pw2")
         Assert.EndsWith("/admin/admin_first.aspx", normal.LastUrl)
@@ -171,6 +184,19 @@ Public Class AdminSiteTests
             Dim log As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(html, "<textarea[^>]*>(.*?)</textarea>", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value)
             Assert.Contains("<BR>", log)
             Assert.Contains(button(2), b.PostBack(Fields("logEntryRepeater", log, button(0), button(1))))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub QueryText_IsShownAsTextOnTheListPages()
+        Dim b As Browser = Admin()
+        Dim mark As String = Uri.EscapeDataString("标记<1>")
+        For Each page As String In New String() {"admin/admin_manage.aspx?message=" & mark, "admin/admin_manage.aspx?nclassid=1&select_name=" & mark,
+                "admin/admin_manage.aspx?zhuantiid=1&zhuantiname=" & mark, "admin/admin_manage.aspx?key=x&searchtypeway=" & mark,
+                "admin/admin_zhuanti.aspx?message=" & mark, "zhuantilist.aspx?message=" & mark}
+            Dim html As String = b.Get(site.Url(page))
+            Assert.Contains("标记&lt;1&gt;", html)
+            Assert.DoesNotMatch(">[^<""]*标记<1>", html)
         Next
     End Sub
 

@@ -37,6 +37,11 @@ Public Class FormTests
         Assert.Contains("注册成功", Register(site, b, "newreader"))
         Assert.Equal("newreader|学生|普通用户", site.Sql("SELECT UserName,UserClass,UserGroup FROM UserDB WHERE UserName='newreader'"))
         Assert.Contains("此帐号已经存在", Register(site, New Browser(), "newreader"))
+        b.Get(site.Url("user_reg.aspx"))
+        Assert.Contains("两次密码不同", b.PostBack(New Dictionary(Of String, String) From {
+            {"UsersName", "mismatch"}, {"UsersPwd", "pass123"}, {"ConfirmPwd", "other"}, {"passwordquestion", "问"},
+            {"questionanswer", "答"}, {"UsersEmail", "not-an-email"}, {"DropDownList_userognization", "学生"}, {"btnReg", "注册"}}))
+        Assert.Equal("0", site.Sql("SELECT count(*) FROM UserDB WHERE UserName='mismatch'"))
     End Sub
 
     <Fact>
@@ -63,6 +68,12 @@ Public Class FormTests
         Assert.Contains("UserName=loginreader", info)
         Assert.Contains("UserGroup=普通用户", info)
         Assert.Contains("Upload_Level=1", info)
+        For i As Integer = 1 To 4
+            LogIn(site, New Browser(), "loginreader", "wrong")
+        Next
+        Dim locked As String = LogIn(site, New Browser(), "loginreader", "pass123")
+        Assert.Contains("登陆暂时封锁", locked)
+        Assert.DoesNotContain("登录成功", locked)
     End Sub
 
     <Fact>
@@ -74,6 +85,11 @@ Public Class FormTests
             {"TextBox_content", "看看"}, {"send_button", "发送"}}
         b.Get(url)
         Assert.Contains("EMAIL发送过程中出现错误", b.PostBack(fields))
+        b.Get(url)
+        fields("TextBox_receive_email") = "friend"
+        Assert.DoesNotContain("EMAIL发送", b.PostBack(fields))
+        Assert.Contains("EMAIL格式不对", b.Html)
+        fields("TextBox_receive_email") = "friend@localhost"
 
         Dim maildir As String = Path.Combine(site.WebRoot, "maildir")
         Dim smtp As Process = Process.Start("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:25 -c aiosmtpd.handlers.Mailbox " & maildir)
@@ -119,6 +135,15 @@ Public Class FormTests
         Assert.EndsWith("/admin/htmledit/filenotfound.aspx", b.LastUrl)
 
         Register(site, New Browser(), "uploader")
+        Register(site, New Browser(), "reader")
+        site.Sql("INSERT INTO UserGroup (UserGroupId,UserGroup,Upload_Level) VALUES (90,'只读',0); UPDATE UserDB SET UserGroupId=90 WHERE UserName='reader'")
+        LogIn(site, b, "reader", "pass123")
+        Dim forged As New Browser()
+        For Each c As Cookie In b.Cookies.GetCookies(New Uri(site.Url("")))
+            forged.Cookies.Add(If(c.Name = "UserInfo", New Cookie("UserInfo", "UserName=reader&Upload_Level=1", "/", "127.0.0.1"), c))
+        Next
+        forged.Get(site.Url("admin/htmledit/uploadfile.aspx"))
+        Assert.EndsWith("/admin/htmledit/filenotfound.aspx", forged.LastUrl)
         LogIn(site, b, "uploader", "pass123")
         b.Get(site.Url("admin/htmledit/uploadfile.aspx"))
         Assert.Contains("错误！", b.PostBackFile(New Dictionary(Of String, String) From {{"button_upfile", "上传"}}, "inpfileup", "", New Byte() {}))

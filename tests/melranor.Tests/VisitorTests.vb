@@ -23,6 +23,7 @@ Public Class VisitorTests
         Dim latest As String = html.Substring(html.IndexOf("最新文章"), html.IndexOf("推荐文章") - html.IndexOf("最新文章"))
         Assert.Contains("首页已发布", latest)
         Assert.DoesNotContain("首页未发布", html)
+        Assert.Contains("最新文章", New Browser().Get(site.Url("index.aspx?newsid=99999")))
     End Sub
 
     <Fact>
@@ -44,6 +45,8 @@ Public Class VisitorTests
     Public Sub Search_LandsOnFenyeWithTheMatchingTitleOnly()
         site.AddArticle("搜索目标文章", True, 13)
         site.AddArticle("另一篇无关", True, 13)
+        site.AddArticle("搜索R&B文章", True, 13)
+        site.AddArticle("搜索R其他", True, 13)
         Dim b As New Browser()
         b.Get(site.Url("index.aspx"))
         Dim html As String = b.PostBack(New Dictionary(Of String, String) From {
@@ -51,6 +54,11 @@ Public Class VisitorTests
         Assert.Contains("/fenye.aspx?key=", b.LastUrl)
         Assert.Contains(">搜索目标文章<", Grid(html))
         Assert.DoesNotContain("另一篇无关", Grid(html))
+        b.Get(site.Url("index.aspx"))
+        html = b.PostBack(New Dictionary(Of String, String) From {
+            {"head1$search_key", "R&B"}, {"head1$search_type", "0"}, {"head1$nclass", ""}, {"head1$search_botton", "搜索"}})
+        Assert.Contains(">搜索R&B文章<", Grid(html))
+        Assert.DoesNotContain("搜索R其他", Grid(html))
     End Sub
 
     <Fact>
@@ -65,6 +73,10 @@ Public Class VisitorTests
         Assert.Equal("1", site.Sql("SELECT hits FROM article WHERE newsid=" & id))
         b.Get(site.Url("listview.aspx?newsid=99999"))
         Assert.EndsWith("/js/error.htm", b.LastUrl)
+        site.Sql("UPDATE type SET type='R&B' WHERE typeid=14; UPDATE article SET typename='R&B', shtml_y=1, shtmlurl='missing.htm' WHERE newsid=" & id)
+        html = b.Get(site.Url("listview.aspx?newsid=" & id))
+        Assert.Contains("<p>浏览文章 正文</p>", html)
+        Assert.Contains("select_name=R%26B", html)
     End Sub
 
     <Fact>
@@ -81,8 +93,9 @@ Public Class VisitorTests
         Dim before As Integer = CInt(site.Sql("SELECT today FROM counters WHERE id=1"))
         Dim visitor As New Browser()
         visitor.Get(site.Url("index.aspx"))
+        visitor.Get(site.Url("fenye.aspx?typeid=1"))
         Dim html As String = visitor.Get(site.Url("index.aspx"))
-        Assert.True(CInt(site.Sql("SELECT today FROM counters WHERE id=1")) > before)
+        Assert.Equal(before + 1, CInt(site.Sql("SELECT today FROM counters WHERE id=1")))
         Assert.Contains("您来自：私有网络内部地址", html)
         Assert.Contains("Copyright melranor news", html)
     End Sub

@@ -36,6 +36,7 @@ namespace solmetia.Tests
 
 				Assert.Equal("super", u.CheckAdminUserLogin("admin", "admin").OsKey);
 				Assert.Null(u.CheckAdminUserLogin("admin", "nope").OsKey);
+				Assert.Null(u.CheckAdminUserLogin("admin", "").OsKey);
 			}
 		}
 

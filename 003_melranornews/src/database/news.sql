@@ -28,7 +28,7 @@ INSERT INTO UserGroup (UserGroupId, UserGroup, Html_Level, Upload_Level, ShengHe
 INSERT INTO UserGroup (UserGroupId, UserGroup, Html_Level, Upload_Level, ShengHe_Level, MonthePlan_level) VALUES (5, '校内一般用户', 1, 1, 1, 1);
 INSERT INTO UserClass (UserClassName) VALUES ('学生');
 INSERT INTO UserClass (UserClassName) VALUES ('教师');
-INSERT INTO ArticleAdmin (UserName, TrueName, PassWD, OsKey) VALUES ('admin', '管理员', 'admin', 'super');
+INSERT INTO ArticleAdmin (UserName, TrueName, PassWD, OsKey) VALUES ('admin', '管理员', '21232F297A57A5A743894A0E4A801FC3', 'super');
 INSERT INTO aNclass (Nclass) VALUES ('新闻中心');
 -- ip numbers as AddressClass.ChangeIpAdressToInt64 makes them (a.b.c.d as a number, less one)
 INSERT INTO Address VALUES (2130706431, 2147483646, '本机', '回环地址');

@@ -95,7 +95,7 @@ namespace melranor.article.twotipclass
 			{
 				_boolean_state_userlogin = false;
 			}
-			else if (HttpContext.Current.Request.Cookies["UserInfo"]["UserName"]!="" )
+			else if (HttpContext.Current.User.Identity.IsAuthenticated && HttpContext.Current.Request.Cookies["UserInfo"]["UserName"]==HttpContext.Current.User.Identity.Name)
 			{
 				HttpContext.Current.Session["userlogin_state"]=true;
 				_boolean_state_userlogin=true;
@@ -144,7 +144,7 @@ namespace melranor.article.twotipclass
 			_checkresult =new AdminUserInfo();
 			string _selection_run_SQL = "";
 			username = SqlString(username);
-			userpassword = SqlString(userpassword);
+			userpassword = SqlString(new StringClass().md5_screat_string(userpassword));
 			if (userpassword =="" || userpassword == null)
 			{
 				_selection_run_SQL = "select * from ArticleAdmin where UserName= '" + username + "'";
