@@ -16,11 +16,11 @@ Public Class FormTests
         Return WebUtility.HtmlDecode(Regex.Match(html, "id=""" & id & """[^>]*value=""([^""]*)""").Groups(1).Value)
     End Function
 
-    Friend Shared Function Register(ByVal site As SiteHost, ByVal b As Browser, ByVal name As String) As String
+    Friend Shared Function Register(ByVal site As SiteHost, ByVal b As Browser, ByVal name As String, Optional ByVal confirm As String = "pass123", Optional ByVal email As String = Nothing) As String
         b.Get(site.Url("user_reg.aspx"))
         Return b.PostBack(New Dictionary(Of String, String) From {
-            {"UsersName", name}, {"UsersPwd", "pass123"}, {"ConfirmPwd", "pass123"}, {"passwordquestion", "问"},
-            {"questionanswer", "答"}, {"UsersEmail", name & "@localhost"}, {"DropDownList_userognization", "学生"}, {"btnReg", "注册"}})
+            {"UsersName", name}, {"UsersPwd", "pass123"}, {"ConfirmPwd", confirm}, {"passwordquestion", "问"},
+            {"questionanswer", "答"}, {"UsersEmail", If(email, name & "@localhost")}, {"DropDownList_userognization", "学生"}, {"btnReg", "注册"}})
     End Function
 
     Friend Shared Function LogIn(ByVal site As SiteHost, ByVal b As Browser, ByVal name As String, ByVal password As String) As String
@@ -37,10 +37,7 @@ Public Class FormTests
         Assert.Contains("注册成功", Register(site, b, "newreader"))
         Assert.Equal("newreader|学生|普通用户", site.Sql("SELECT UserName,UserClass,UserGroup FROM UserDB WHERE UserName='newreader'"))
         Assert.Contains("此帐号已经存在", Register(site, New Browser(), "newreader"))
-        b.Get(site.Url("user_reg.aspx"))
-        Assert.Contains("两次密码不同", b.PostBack(New Dictionary(Of String, String) From {
-            {"UsersName", "mismatch"}, {"UsersPwd", "pass123"}, {"ConfirmPwd", "other"}, {"passwordquestion", "问"},
-            {"questionanswer", "答"}, {"UsersEmail", "not-an-email"}, {"DropDownList_userognization", "学生"}, {"btnReg", "注册"}}))
+        Assert.Contains("两次密码不同", Register(site, b, "mismatch", "other", "not-an-email"))
         Assert.Equal("0", site.Sql("SELECT count(*) FROM UserDB WHERE UserName='mismatch'"))
     End Sub
 
