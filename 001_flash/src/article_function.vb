@@ -27,7 +27,7 @@ Public Class article_function
         retstr = Replace(retstr, "'", "’")
         retstr = Replace(retstr, "|", "｜")
         retstr = Replace(retstr, "%", "％")
-        retstr = Replace(retstr, Mid(" "" ", 2, 1), "&quot;")
+        retstr = Replace(retstr, """", "&quot;")
         changechr = retstr
     End Function
 
@@ -38,13 +38,13 @@ Public Class article_function
 
     Public Shared Function doCode(ByVal fString, ByVal fOTag, ByVal fCTag, ByVal fROTag, ByVal fRCTag)
         Dim fOPointer, fCPointer
-        fOPointer = InStr(1, fString, fOTag, 1)
-        fCPointer = InStr(1, fString, fCTag, 1)
+        fOPointer = InStr(1, fString, fOTag, vbTextCompare)
+        fCPointer = InStr(1, fString, fCTag, vbTextCompare)
         Do While fCPointer > 0 And fOPointer > 0
-            fString = Replace(fString, fOTag, fROTag, 1, 1, 1)
-            fString = Replace(fString, fCTag, fRCTag, 1, 1, 1)
-            fOPointer = InStr(1, fString, fOTag, 1)
-            fCPointer = InStr(1, fString, fCTag, 1)
+            fString = Replace(fString, fOTag, fROTag, 1, 1, vbTextCompare)
+            fString = Replace(fString, fCTag, fRCTag, 1, 1, vbTextCompare)
+            fOPointer = InStr(1, fString, fOTag, vbTextCompare)
+            fCPointer = InStr(1, fString, fCTag, vbTextCompare)
         Loop
         doCode = fString
     End Function
@@ -103,8 +103,8 @@ Public Class article_function
                 temp_cust_start = "<font color=""" & AttrText(temp_ubb_code) & """>"
                 temp_ubb_code2 = SearchUBB(temp_cust_code, "[color=" & temp_ubb_code & "]", "[/color]")
                 If temp_ubb_code2 <> "" Then
-                    temp_cust_code = Replace(temp_cust_code, "[color=" & temp_ubb_code & "]", temp_cust_start, 1, 1, 1)
-                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/color]", temp_cust_start & temp_ubb_code2 & "</font>", 1, 1, 1)
+                    temp_cust_code = Replace(temp_cust_code, "[color=" & temp_ubb_code & "]", temp_cust_start, 1, 1, vbTextCompare)
+                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/color]", temp_cust_start & temp_ubb_code2 & "</font>", 1, 1, vbTextCompare)
                 Else
                     Exit Do
                 End If
@@ -130,8 +130,8 @@ Public Class article_function
                 temp_cust_start = temp_cust_start.Replace("[/html]", "")
                 temp_cust_start = temp_cust_start.Replace("&lt;br&gt;", "<br>")
                 temp_cust_start = "<BR><table cellpadding=0 cellspacing=0 border=0 WIDTH=90% bgcolor=#000000 align=center><tr><td><table width=100% cellpadding=5 cellspacing=1 border=0><TR><TD BGCOLOR=#F8F8F8>" & temp_cust_start
-                temp_cust_code = Replace(temp_cust_code, "[quote]" & temp_ubb_code, temp_cust_start, 1, 1, 1)
-                temp_cust_code = Replace(temp_cust_code, temp_cust_start & "[/quote]", temp_cust_start & "</td></tr></table></td></tr></table><br>", 1, 1, 1)
+                temp_cust_code = Replace(temp_cust_code, "[quote]" & temp_ubb_code, temp_cust_start, 1, 1, vbTextCompare)
+                temp_cust_code = Replace(temp_cust_code, temp_cust_start & "[/quote]", temp_cust_start & "</td></tr></table></td></tr></table><br>", 1, 1, vbTextCompare)
             Else
                 Exit Do
             End If
@@ -147,8 +147,8 @@ Public Class article_function
             If temp_ubb_code <> "" Then
                 temp_cust_start = UrlAttr(furl(MsUBB(temp_ubb_code)))
                 temp_cust_start = "<img src='" & temp_cust_start
-                temp_cust_code = Replace(temp_cust_code, "[img]" & temp_ubb_code, temp_cust_start, 1, 1, 1)
-                temp_cust_code = Replace(temp_cust_code, temp_cust_start & "[/img]", temp_cust_start & "' align=center border=0 title=按此在新窗口浏览图片 onload=""javascript:if(this.width>250)this.width=250"" onclick=""window.open(this.src,'_blank');"">", 1, 1, 1)
+                temp_cust_code = Replace(temp_cust_code, "[img]" & temp_ubb_code, temp_cust_start, 1, 1, vbTextCompare)
+                temp_cust_code = Replace(temp_cust_code, temp_cust_start & "[/img]", temp_cust_start & "' align=center border=0 title=按此在新窗口浏览图片 onload=""javascript:if(this.width>250)this.width=250"" onclick=""window.open(this.src,'_blank');"">", 1, 1, vbTextCompare)
             Else
                 Exit Do
             End If
@@ -165,8 +165,8 @@ Public Class article_function
                 temp_cust_start = "<a href=""" & UrlAttr(temp_ubb_code) & """ target=_blank>"
                 temp_ubb_code2 = SearchUBB(temp_cust_code, "[url=" & temp_ubb_code & "]", "[/url]")
                 If temp_ubb_code2 <> "" Then
-                    temp_cust_code = Replace(temp_cust_code, "[url=" & temp_ubb_code & "]", temp_cust_start, 1, 1, 1)
-                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/url]", temp_cust_start & temp_ubb_code2 & "</a>", 1, 1, 1)
+                    temp_cust_code = Replace(temp_cust_code, "[url=" & temp_ubb_code & "]", temp_cust_start, 1, 1, vbTextCompare)
+                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/url]", temp_cust_start & temp_ubb_code2 & "</a>", 1, 1, vbTextCompare)
                 Else
                     Exit Do
                 End If
@@ -194,8 +194,8 @@ Public Class article_function
                 temp_cust_start = "<font size=" & temp_cust_start & ">"
                 temp_ubb_code2 = SearchUBB(temp_cust_code, "[size=" & temp_ubb_code & "]", "[/size]")
                 If temp_ubb_code2 <> "" Then
-                    temp_cust_code = Replace(temp_cust_code, "[size=" & temp_ubb_code & "]", temp_cust_start, 1, 1, 1)
-                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/size]", temp_cust_start & temp_ubb_code2 & "</font>", 1, 1, 1)
+                    temp_cust_code = Replace(temp_cust_code, "[size=" & temp_ubb_code & "]", temp_cust_start, 1, 1, vbTextCompare)
+                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/size]", temp_cust_start & temp_ubb_code2 & "</font>", 1, 1, vbTextCompare)
                 Else
                     Exit Do
                 End If
@@ -215,8 +215,8 @@ Public Class article_function
                 temp_cust_start = "<font face=""" & AttrText(temp_ubb_code) & """>"
                 temp_ubb_code2 = SearchUBB(temp_cust_code, "[font=" & temp_ubb_code & "]", "[/font]")
                 If temp_ubb_code2 <> "" Then
-                    temp_cust_code = Replace(temp_cust_code, "[font=" & temp_ubb_code & "]", temp_cust_start, 1, 1, 1)
-                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/font]", temp_cust_start & temp_ubb_code2 & "</font>", 1, 1, 1)
+                    temp_cust_code = Replace(temp_cust_code, "[font=" & temp_ubb_code & "]", temp_cust_start, 1, 1, vbTextCompare)
+                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/font]", temp_cust_start & temp_ubb_code2 & "</font>", 1, 1, vbTextCompare)
                 Else
                     Exit Do
                 End If
@@ -236,8 +236,8 @@ Public Class article_function
                 temp_cust_start = "<div align=""" & AttrText(temp_ubb_code) & """>"
                 temp_ubb_code2 = SearchUBB(temp_cust_code, "[align=" & temp_ubb_code & "]", "[/align]")
                 If temp_ubb_code2 <> "" Then
-                    temp_cust_code = Replace(temp_cust_code, "[align=" & temp_ubb_code & "]", temp_cust_start, 1, 1, 1)
-                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/align]", temp_cust_start & temp_ubb_code2 & "</div>", 1, 1, 1)
+                    temp_cust_code = Replace(temp_cust_code, "[align=" & temp_ubb_code & "]", temp_cust_start, 1, 1, vbTextCompare)
+                    temp_cust_code = Replace(temp_cust_code, temp_cust_start & temp_ubb_code2 & "[/align]", temp_cust_start & temp_ubb_code2 & "</div>", 1, 1, vbTextCompare)
                 Else
                     Exit Do
                 End If
@@ -281,7 +281,7 @@ Public Class article_function
                 temp_cust_start = MsUBB(temp_cust_start)
                 temp_cust_end = SearchUBB(temp_cust_code, "[swf=" & temp_ubb_code & "]", "[/swf]")
                 If temp_cust_end <> "" Then
-                    temp_cust_code = Replace(temp_cust_code, "[swf=" & temp_ubb_code & "]" & temp_cust_end & "[/swf]", temp_cust_start, 1, 1, 1)
+                    temp_cust_code = Replace(temp_cust_code, "[swf=" & temp_ubb_code & "]" & temp_cust_end & "[/swf]", temp_cust_start, 1, 1, vbTextCompare)
                     temp_cust_code = temp_cust_code.Replace(tempurl, UrlAttr(MsUBB(temp_cust_end)))
                 Else
                     Exit Do
@@ -358,9 +358,9 @@ Public Class article_function
                 End Select
                 If pic_end <> "jpg" And pic_end <> "gif" And pic_end <> "bmp" Then
                     tempurl = "<a href=""" & UrlAttr(tempurl) & """ target=_blank title=点此下载><img src=""images/" + pic + """ border=0>  作者上传的文件：" & temp_end_code & "，点此下载</a>"
-                    temp_cust_code = Replace(temp_cust_code, temp_ubb_code & temp_cust_start & "[/upload]", tempurl, 1, 1, 1)
+                    temp_cust_code = Replace(temp_cust_code, temp_ubb_code & temp_cust_start & "[/upload]", tempurl, 1, 1, vbTextCompare)
                 Else
-                    temp_cust_code = Replace(temp_cust_code, temp_ubb_code & temp_cust_start, MsUBB(temp_ubb_code) & temp_cust_start, 1, 1, 1)
+                    temp_cust_code = Replace(temp_cust_code, temp_ubb_code & temp_cust_start, MsUBB(temp_ubb_code) & temp_cust_start, 1, 1, vbTextCompare)
                 End If
             Else
                 Exit Do
@@ -398,8 +398,8 @@ Public Class article_function
                 temp_cust_start = Replace(temp_cust_start, "<p></p>", Chr(10) + Chr(10), 1, -1, vbBinaryCompare)
                 temp_cust_start = Replace(temp_cust_start, "<BR>", Chr(10), 1, -1, vbBinaryCompare)
                 temp_cust_start = "<BR>&nbsp;&nbsp;&nbsp;&nbsp;<IMG src=images/code.gif align=absBottom>该篇文章附带的 HTML 代码片段如下：<table cellpadding=0 cellspacing=0 border=0 WIDTH=90% align=center><tr><td><TEXTAREA name=textfield style=""width:100%"" rows=10>" & temp_cust_start
-                temp_cust_code = Replace(temp_cust_code, "＄HTML＄" & temp_ubb_code, temp_cust_start, 1, 1, 1)
-                temp_cust_code = Replace(temp_cust_code, temp_cust_start & "＄/HTML＄", temp_cust_start & "</TEXTAREA><INPUT onclick=runEx() type=button value=运行此段代码 name=Button1> <INPUT onclick=copy() type=button value=复制到剪贴板 name=Button2></td></tr></table>", 1, 1, 1)
+                temp_cust_code = Replace(temp_cust_code, "＄HTML＄" & temp_ubb_code, temp_cust_start, 1, 1, vbTextCompare)
+                temp_cust_code = Replace(temp_cust_code, temp_cust_start & "＄/HTML＄", temp_cust_start & "</TEXTAREA><INPUT onclick=runEx() type=button value=运行此段代码 name=Button1> <INPUT onclick=copy() type=button value=复制到剪贴板 name=Button2></td></tr></table>", 1, 1, vbTextCompare)
             Else
                 Exit Do
             End If
@@ -414,8 +414,8 @@ Public Class article_function
             temp_ubb_code = SearchUBB(temp_cust_code, "[move]", "[/move]")
             If temp_ubb_code <> "" Then
                 temp_cust_start = "<MARQUEE scrollamount=3>" & temp_ubb_code
-                temp_cust_code = Replace(temp_cust_code, "[move]" & temp_ubb_code, temp_cust_start, 1, 1, 1)
-                temp_cust_code = Replace(temp_cust_code, temp_cust_start & "[/move]", temp_cust_start & "</marquee>", 1, 1, 1)
+                temp_cust_code = Replace(temp_cust_code, "[move]" & temp_ubb_code, temp_cust_start, 1, 1, vbTextCompare)
+                temp_cust_code = Replace(temp_cust_code, temp_cust_start & "[/move]", temp_cust_start & "</marquee>", 1, 1, vbTextCompare)
             Else
                 Exit Do
             End If
@@ -430,8 +430,8 @@ Public Class article_function
             temp_ubb_code = SearchUBB(temp_cust_code, "[fly]", "[/fly]")
             If temp_ubb_code <> "" Then
                 temp_cust_start = "<marquee width=90% behavior=alternate scrollamount=3>" & temp_ubb_code
-                temp_cust_code = Replace(temp_cust_code, "[fly]" & temp_ubb_code, temp_cust_start, 1, 1, 1)
-                temp_cust_code = Replace(temp_cust_code, temp_cust_start & "[/fly]", temp_cust_start & "</marquee>", 1, 1, 1)
+                temp_cust_code = Replace(temp_cust_code, "[fly]" & temp_ubb_code, temp_cust_start, 1, 1, vbTextCompare)
+                temp_cust_code = Replace(temp_cust_code, temp_cust_start & "[/fly]", temp_cust_start & "</marquee>", 1, 1, vbTextCompare)
             Else
                 Exit Do
             End If
@@ -462,8 +462,8 @@ Public Class article_function
                 temp_cust_start = MsUBB(temp_cust_start)
                 temp_cust_end = SearchUBB(temp_cust_code, "[mp=" & temp_ubb_code & "]", "[/mp]")
                 If temp_cust_end <> "" Then
-                    temp_cust_code = Replace(temp_cust_code, "[mp=" & temp_ubb_code & "]" & temp_cust_end & "[/mp]", temp_cust_start, 1, 1, 1)
-                    temp_cust_code = Replace(temp_cust_code, tempurl, UrlAttr(MsUBB(temp_cust_end)), 1, -1, 1)
+                    temp_cust_code = Replace(temp_cust_code, "[mp=" & temp_ubb_code & "]" & temp_cust_end & "[/mp]", temp_cust_start, 1, 1, vbTextCompare)
+                    temp_cust_code = Replace(temp_cust_code, tempurl, UrlAttr(MsUBB(temp_cust_end)), 1, -1, vbTextCompare)
                 Else
                     Exit Do
                 End If
@@ -496,8 +496,8 @@ Public Class article_function
                 temp_cust_start = MsUBB(temp_cust_start)
                 temp_cust_end = SearchUBB(temp_cust_code, "[rm=" & temp_ubb_code & "]", "[/rm]")
                 If temp_cust_end <> "" Then
-                    temp_cust_code = Replace(temp_cust_code, "[rm=" & temp_ubb_code & "]" & temp_cust_end & "[/rm]", temp_cust_start, 1, 1, 1)
-                    temp_cust_code = Replace(temp_cust_code, tempurl, UrlAttr(MsUBB(temp_cust_end)), 1, -1, 1)
+                    temp_cust_code = Replace(temp_cust_code, "[rm=" & temp_ubb_code & "]" & temp_cust_end & "[/rm]", temp_cust_start, 1, 1, vbTextCompare)
+                    temp_cust_code = Replace(temp_cust_code, tempurl, UrlAttr(MsUBB(temp_cust_end)), 1, -1, vbTextCompare)
                 Else
                     Exit Do
                 End If
@@ -530,8 +530,8 @@ Public Class article_function
                 temp_cust_start = MsUBB(temp_cust_start)
                 temp_cust_end = SearchUBB(temp_cust_code, "[qt=" & temp_ubb_code & "]", "[/qt]")
                 If temp_cust_end <> "" Then
-                    temp_cust_code = Replace(temp_cust_code, "[qt=" & temp_ubb_code & "]" & temp_cust_end & "[/qt]", temp_cust_start, 1, 1, 1)
-                    temp_cust_code = Replace(temp_cust_code, tempurl, UrlAttr(MsUBB(temp_cust_end)), 1, -1, 1)
+                    temp_cust_code = Replace(temp_cust_code, "[qt=" & temp_ubb_code & "]" & temp_cust_end & "[/qt]", temp_cust_start, 1, 1, vbTextCompare)
+                    temp_cust_code = Replace(temp_cust_code, tempurl, UrlAttr(MsUBB(temp_cust_end)), 1, -1, vbTextCompare)
                 Else
                     Exit Do
                 End If
@@ -564,8 +564,8 @@ Public Class article_function
                 temp_cust_start = MsUBB(temp_cust_start)
                 temp_cust_end = SearchUBB(temp_cust_code, "[dir=" & temp_ubb_code & "]", "[/dir]")
                 If temp_cust_end <> "" Then
-                    temp_cust_code = Replace(temp_cust_code, "[dir=" & temp_ubb_code & "]" & temp_cust_end & "[/dir]", temp_cust_start, 1, 1, 1)
-                    temp_cust_code = Replace(temp_cust_code, tempurl, UrlAttr(MsUBB(temp_cust_end)), 1, -1, 1)
+                    temp_cust_code = Replace(temp_cust_code, "[dir=" & temp_ubb_code & "]" & temp_cust_end & "[/dir]", temp_cust_start, 1, 1, vbTextCompare)
+                    temp_cust_code = Replace(temp_cust_code, tempurl, UrlAttr(MsUBB(temp_cust_end)), 1, -1, vbTextCompare)
                 Else
                     Exit Do
                 End If
@@ -582,11 +582,11 @@ Public Class article_function
         StartPos = 1
         Do While ReStr = ""
             ReStr = ""
-            StartPos = InStr(StartPos, Code, StartTxt, 1)
+            StartPos = InStr(StartPos, Code, StartTxt, vbTextCompare)
             If StartPos = 0 Then
                 Exit Do
             End If
-            EndPos = InStr(StartPos, Code, EndTxt, 1)
+            EndPos = InStr(StartPos, Code, EndTxt, vbTextCompare)
             If EndPos = 0 Then
                 Exit Do
             End If
