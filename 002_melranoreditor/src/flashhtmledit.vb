@@ -19,11 +19,11 @@ Public Class flashhtmledit
     Public Event EditorHTMLSaved As EditorHTMLSavedHandler
 
     '控件屬性設置
-    Private _colorPikcerURL As String = "htmledit/ColorPicker.html"    '選擇顏色的頁面的URL
+    Private _colorPickerURL As String = "htmledit/ColorPicker.html"    '選擇顏色的頁面的URL
     Private _specialCharsURL As String = "htmledit/specialChars.html"    '特殊符號頁面的URL
     Private _imageManager As String = "htmledit/ImageManage.html"
     Private _tableEditor As String = "htmledit/Table.html"
-    Private _mediapickeurl As String = "htmledit/MediaPicker.html"
+    Private _mediapickerurl As String = "htmledit/MediaPicker.html"
     Private _uploadfileurl As String = "htmledit/uploadfile.aspx"
     Private _quoteurl As String = "htmledit/quote.aspx"
 
@@ -33,10 +33,10 @@ Public Class flashhtmledit
      System.ComponentModel.CategoryAttribute("程序选择")> _
     Public Property P_ColorPickerURL() As String
         Get
-            Return Me._colorPikcerURL
+            Return Me._colorPickerURL
         End Get
         Set(ByVal Value As String)
-            Me._colorPikcerURL = Value
+            Me._colorPickerURL = Value
         End Set
     End Property
     <System.ComponentModel.BrowsableAttribute(True), _
@@ -83,10 +83,10 @@ Public Class flashhtmledit
      System.ComponentModel.CategoryAttribute("程序选择")> _
     Public Property P_Mediapickeurl() As String
         Get
-            Return Me._mediapickeurl
+            Return Me._mediapickerurl
         End Get
         Set(ByVal Value As String)
-            Me._mediapickeurl = Value
+            Me._mediapickerurl = Value
         End Set
     End Property
     <System.ComponentModel.BrowsableAttribute(True), _
@@ -154,7 +154,7 @@ Public Class flashhtmledit
     Private _subscriptImage As String = Me._buttonimagespath & "subscript.gif"
     Private _superscriptImage As String = Me._buttonimagespath & "superscript.gif"
     Private _linkImage As String = Me._buttonimagespath & "link.gif"
-    Private _emailmage As String = Me._buttonimagespath & "email.gif"
+    Private _emailImage As String = Me._buttonimagespath & "email.gif"
     Private _hrImage As String = Me._buttonimagespath & "hr.gif"
     Private _imageImage As String = Me._buttonimagespath & "image.gif"
     Private _tableImage As String = Me._buttonimagespath & "table.gif"
@@ -169,8 +169,8 @@ Public Class flashhtmledit
     Private _shockwaveimage As String = Me._buttonimagespath & "shockwave.gif"
     Private _separatorImage As String = Me._buttonimagespath & "separator.gif"
     Private _uploadImage As String = Me._buttonimagespath & "file.gif"
-    Private _flywordmage As String = Me._buttonimagespath & "fly.gif"
-    Private _movewordmage As String = Me._buttonimagespath & "move.gif"
+    Private _flywordImage As String = Me._buttonimagespath & "fly.gif"
+    Private _movewordImage As String = Me._buttonimagespath & "move.gif"
 
 #End Region
 
@@ -308,7 +308,7 @@ System.ComponentModel.CategoryAttribute("开关设置")> _
 
         RaiseEvent EditorHTMLSaved(Me, e)
     End Sub
-    Private Sub ImageButton1_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs)
+    Private Sub saveButton_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs)
         HTMLValue = Page.Request.Params("HTMLContent")
 
         Dim Args As EditorEventArgs = New EditorEventArgs()
@@ -469,7 +469,7 @@ System.ComponentModel.CategoryAttribute("开关设置")> _
             .Height = System.Web.UI.WebControls.Unit.Pixel(21)
         End With
         '说明文字
-        Dim Titit As New TableCell
+        Dim spaceCell As New TableCell
         Dim editorHeader As TableCell = New TableCell()
         If Me._showcopyright = True Then editorHeader.Controls.Add(New LiteralControl("<FONT color=#0099ff><FONT face=Wingdings><FONT size=3>T</FONT></FONT></FONT>（-请在此加入文章内容-）           DOTNET HTML编辑器 1.0 CopyRight: <A href=" & Chr(34) & " mailto:author@mail.example" & Chr(34) & "><FONT color=#0099ff>WEBMASTER</FONT></A>")) Else editorHeader.Controls.Add(New LiteralControl("<FONT color=#0099ff><FONT face=Wingdings><FONT size=3>T</FONT></FONT></FONT>（--请在此加入文章内容--）"))
 
@@ -528,10 +528,10 @@ System.ComponentModel.CategoryAttribute("开关设置")> _
             editorToolbar2.Cells.Add(AddCellAttributes(CreateCommandButton("cmdExec('InsertImage')", "插入、修改图片", _imageImage)))
             editorToolbar2.Cells.Add(AddCellAttributes(CreateCommandButton("cmdExec('MediaImage')", "插入多媒体文件", _mediaImage)))
             If Me._uploadfilebool = 1 Then editorToolbar2.Cells.Add(AddCellAttributes(CreateCommandButton("cmdExec('uploadImage')", "上传文件", _uploadImage)))
-            Titit.Controls.Add(New LiteralControl("&nbsp;"))
-            editorToolbar2.Cells.Add(Titit)
-            editorToolbar2.Cells.Add(Titit)
-            editorToolbar2.Cells.Add(Titit)
+            spaceCell.Controls.Add(New LiteralControl("&nbsp;"))
+            editorToolbar2.Cells.Add(spaceCell)
+            editorToolbar2.Cells.Add(spaceCell)
+            editorToolbar2.Cells.Add(spaceCell)
             editorToolbar2.Cells.Add(separatorCell())
 
             editorToolbar2.Cells.Add(AddCellAttributes(CreateCommandButton("cmdExec('helpabout')", "帮助", _helpImage)))
@@ -549,12 +549,12 @@ System.ComponentModel.CategoryAttribute("开关设置")> _
             editorToolbar.Cells.Add(AddCellAttributes(CreateCommandButton("center()", "对齐", _centerImage)))
             editorToolbar.Cells.Add(AddCellAttributes(CreateCommandButton("list()", "目录", _numListImage)))
             editorToolbar.Cells.Add(AddCellAttributes(CreateCommandButton("hyperlink()", "超级连接", _linkImage)))
-            editorToolbar.Cells.Add(AddCellAttributes(CreateCommandButton("email()", "Email连接", _emailmage)))
+            editorToolbar.Cells.Add(AddCellAttributes(CreateCommandButton("email()", "Email连接", _emailImage)))
             editorToolbar.Cells.Add(separatorCell())
             editorToolbar.Cells.Add(AddCellAttributes(CreateCommandButton("showcode()", "源码", _programcodeimage)))
             editorToolbar.Cells.Add(AddCellAttributes(CreateCommandButton("quote()", "引用", _quoteImage)))
-            editorToolbar.Cells.Add(AddCellAttributes(CreateCommandButton("setfly()", "飞行字", _flywordmage)))
-            editorToolbar.Cells.Add(AddCellAttributes(CreateCommandButton("move()", "移动字", _movewordmage)))
+            editorToolbar.Cells.Add(AddCellAttributes(CreateCommandButton("setfly()", "飞行字", _flywordImage)))
+            editorToolbar.Cells.Add(AddCellAttributes(CreateCommandButton("move()", "移动字", _movewordImage)))
             editorToolbar.Cells.Add(separatorCell())
             editorToolbar.Cells.Add(AddCellAttributes(CreateCommandButton("image()", "图片", _imageImage)))
             editorToolbar.Cells.Add(AddCellAttributes(CreateCommandButton("flash()", "Flash文件", _mediaImage)))
@@ -599,7 +599,7 @@ System.ComponentModel.CategoryAttribute("开关设置")> _
         saveButton.ID = "saveButton"
         saveButton.ImageUrl = _saveButtonImage
         saveButton.Attributes.Add("onClick", "save()")
-        AddHandler saveButton.Click, AddressOf Me.ImageButton1_Click
+        AddHandler saveButton.Click, AddressOf Me.saveButton_Click
         With cancelButton
             .Attributes.Add("onClick", "clearbutton();return false;")
             .ImageUrl = _cancelButtonImage
@@ -607,9 +607,9 @@ System.ComponentModel.CategoryAttribute("开关设置")> _
 
         saveTableRow.HorizontalAlign = HorizontalAlign.Center
         saveTableRow.Cells.Add(AddCellAttributes(saveButton))
-        saveTableRow.Cells.Add(Titit)
-        saveTableRow.Cells.Add(Titit)
-        saveTableRow.Cells.Add(Titit)
+        saveTableRow.Cells.Add(spaceCell)
+        saveTableRow.Cells.Add(spaceCell)
+        saveTableRow.Cells.Add(spaceCell)
         saveTableRow.Cells.Add(AddCellAttributes(cancelButton))
 
         bottomTable.Rows.Add(saveTableRow)
@@ -1080,11 +1080,11 @@ System.ComponentModel.CategoryAttribute("开关设置")> _
                 .Append("}" + vbCrLf)
                 .Append("function disableSave(){" + vbCrLf)
                 .Append("htmlbool=true;" + vbCrLf)
-                .Append("document.all." & Me.saveButton.ClientID.ToString & ".disabled = true;" + vbCrLf)
+                .Append("document.all." & Me.saveButton.ClientID & ".disabled = true;" + vbCrLf)
                 .Append("}" + vbCrLf)
                 .Append("function enableSave(){" + vbCrLf)
                 .Append("htmlbool=false;" + vbCrLf)
-                .Append("document.all." & Me.saveButton.ClientID.ToString & ".disabled = false;" + vbCrLf)
+                .Append("document.all." & Me.saveButton.ClientID & ".disabled = false;" + vbCrLf)
                 .Append("}" + vbCrLf)
                 .Append("function enableContext()" + vbCrLf)
                 .Append("{" + vbCrLf)
@@ -1174,7 +1174,7 @@ System.ComponentModel.CategoryAttribute("开关设置")> _
                 .Append("	   if (posX + 260 > screenW) { posX = posX - 260 - 40; }" + vbCrLf)
                 .Append("	   if (posY + 200 > screenH) { posY = posY - 200 - 80; }" + vbCrLf)
                 .Append("	   var wPosition   = " & Chr(39) & "dialogLeft:" & Chr(39) & " +posX+ " & Chr(39) & "; dialogTop:" & Chr(39) & " +posY;" + vbCrLf)
-                .Append("	   var arr = showModalDialog('" & Me._mediapickeurl & "', '','dialogWidth:330px; dialogHeight: 126px; '")
+                .Append("	   var arr = showModalDialog('" & Me._mediapickerurl & "', '','dialogWidth:330px; dialogHeight: 126px; '")
                 .Append("	   + " & Chr(39) & "resizable: no; help: no; status: no; scroll: no; " & Chr(39) & "+ wPosition);" + vbCrLf)
                 .Append("  	   HTMLEditor.focus()" + vbCrLf)
                 .Append("	   selSave.pasteHTML(arr)" + vbCrLf)
@@ -1246,7 +1246,7 @@ System.ComponentModel.CategoryAttribute("开关设置")> _
                 .Append("	if (posX + 232 > screenW) { posX = posX - 232 - 40; }" + vbCrLf)
                 .Append("	if (posY + 164 > screenH) { posY = posY - 164 - 80; }" + vbCrLf)
                 .Append("	var wPosition   = " & Chr(39) & "dialogLeft:" & Chr(39) & " +posX+ " & Chr(39) & "; dialogTop:" & Chr(39) & " +posY;" + vbCrLf)
-                .Append("	var newcolor = showModalDialog('" & Me._colorPikcerURL & "', oldcolor," + vbCrLf)
+                .Append("	var newcolor = showModalDialog('" & Me._colorPickerURL & "', oldcolor," + vbCrLf)
                 .Append("	        " & Chr(39) & "dialogWidth:238px; dialogHeight: 187px; " & Chr(39) & vbCrLf)
                 .Append("	+ " & Chr(39) & "resizable: no; help: no; status: no; scroll: no; " & Chr(39) & vbCrLf)
                 .Append("	+ wPosition);" + vbCrLf)
