@@ -50,9 +50,9 @@ Public Class article_function
     End Function
 
     Public Shared Function FormatStr(ByVal fString As String) As String
-        fString = Replace(fString, Chr(13), "")
-        fString = Replace(fString, Chr(10) + Chr(10), "<p></p>")
-        fString = Replace(fString, Chr(10), "<BR>")
+        fString = Replace(fString, vbCr, "")
+        fString = Replace(fString, vbLf + vbLf, "<p></p>")
+        fString = Replace(fString, vbLf, "<BR>")
         fString = Replace(fString, "[BR]", "<BR>")
         fString = Replace(fString, "c:", "")
         fString = Replace(fString, "[swf]", "[swf=400,250]", 1, -1, vbTextCompare)
@@ -376,8 +376,8 @@ Public Class article_function
             temp_ubb_code = SearchUBB(temp_cust_code, "＄UBB_HTML＄", "＄/UBB_HTML＄")
             If temp_ubb_code <> "" Then
                 temp_cust_start = MsUBB(temp_ubb_code)
-                temp_cust_start = temp_cust_start.Replace("<p></p>", Chr(10) + Chr(10))
-                temp_cust_start = temp_cust_start.Replace("<BR>", Chr(10))
+                temp_cust_start = temp_cust_start.Replace("<p></p>", vbLf + vbLf)
+                temp_cust_start = temp_cust_start.Replace("<BR>", vbLf)
                 temp_cust_code = temp_cust_code.Replace("＄UBB_HTML＄" & temp_ubb_code, temp_cust_start)
                 temp_cust_code = temp_cust_code.Replace(temp_cust_start & "＄/UBB_HTML＄", temp_cust_start)
             Else
@@ -395,8 +395,8 @@ Public Class article_function
             temp_ubb_code = SearchUBB(temp_cust_code, "＄HTML＄", "＄/HTML＄")
             If temp_ubb_code <> "" Then
                 temp_cust_start = MsUBB(temp_ubb_code)
-                temp_cust_start = Replace(temp_cust_start, "<p></p>", Chr(10) + Chr(10), 1, -1, vbBinaryCompare)
-                temp_cust_start = Replace(temp_cust_start, "<BR>", Chr(10), 1, -1, vbBinaryCompare)
+                temp_cust_start = Replace(temp_cust_start, "<p></p>", vbLf + vbLf, 1, -1, vbBinaryCompare)
+                temp_cust_start = Replace(temp_cust_start, "<BR>", vbLf, 1, -1, vbBinaryCompare)
                 temp_cust_start = "<BR>&nbsp;&nbsp;&nbsp;&nbsp;<IMG src=images/code.gif align=absBottom>该篇文章附带的 HTML 代码片段如下：<table cellpadding=0 cellspacing=0 border=0 WIDTH=90% align=center><tr><td><TEXTAREA name=textfield style=""width:100%"" rows=10>" & temp_cust_start
                 temp_cust_code = Replace(temp_cust_code, "＄HTML＄" & temp_ubb_code, temp_cust_start, 1, 1, vbTextCompare)
                 temp_cust_code = Replace(temp_cust_code, temp_cust_start & "＄/HTML＄", temp_cust_start & "</TEXTAREA><INPUT onclick=runEx() type=button value=运行此段代码 name=Button1> <INPUT onclick=copy() type=button value=复制到剪贴板 name=Button2></td></tr></table>", 1, 1, vbTextCompare)
