@@ -103,8 +103,8 @@ Public Class Admin_editview
         addInfo.ArticleNewsId = _newsid '文章ID
         addInfo.ArticleAboutKey = Request.Params.Item("about_word").Trim() '关键词
         addInfo.ArticleAuthor = Request.Params.Item("article_author").Trim() '作者
-        Dim zpzpz As iStringClass = HowToUsingMelranor.iStringClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
-        addInfo.ArticleContent = zpzpz.StringChangeSql(Flashhtmledit1.HTMLValue) '文章内容
+        Dim istc As iStringClass = HowToUsingMelranor.iStringClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
+        addInfo.ArticleContent = istc.StringChangeSql(Flashhtmledit1.HTMLValue) '文章内容
         addInfo.ArticleNfrom = Request.Params.Item("article_comefrom").Trim() '来自
         If Not (Request.Params.Item("picurl").Trim() = "") Then
             addInfo.ArticlePicUrl = Request.Params.Item("picurl").Trim() '图片输入）

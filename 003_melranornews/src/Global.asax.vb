@@ -35,25 +35,25 @@ Public Class flashGlobal
             System.IO.Directory.Delete(System.Configuration.ConfigurationSettings.AppSettings("websitepath") & "temp\", True)
         End If
         Dim iss As twotipclass.iSystemClass
-        Dim gget(13) As String
-        gget(0) = "copyright"
-        gget(1) = "WebTitle"
-        gget(2) = "addreadme"
-        gget(3) = "weburl"
-        gget(4) = "htmlurl"
-        gget(5) = "webmastermail"
-        gget(6) = "EmailFlag"
-        gget(7) = "SMTPServer"
-        gget(8) = "opentime"
-        gget(9) = "badword"
-        gget(10) = "uploadFlag"
-        gget(11) = "iflockip"
-        gget(12) = "interipstar"
-        gget(13) = "interipend"
+        Dim applicationKeys(13) As String
+        applicationKeys(0) = "copyright"
+        applicationKeys(1) = "WebTitle"
+        applicationKeys(2) = "addreadme"
+        applicationKeys(3) = "weburl"
+        applicationKeys(4) = "htmlurl"
+        applicationKeys(5) = "webmastermail"
+        applicationKeys(6) = "EmailFlag"
+        applicationKeys(7) = "SMTPServer"
+        applicationKeys(8) = "opentime"
+        applicationKeys(9) = "badword"
+        applicationKeys(10) = "uploadFlag"
+        applicationKeys(11) = "iflockip"
+        applicationKeys(12) = "interipstar"
+        applicationKeys(13) = "interipend"
 
         iss = twotipclass.HowToUsingMelranor.iSystemClass(System.Configuration.ConfigurationSettings.AppSettings("AssemblyFilePath"))
         iss.SetDBConnstring = System.Configuration.ConfigurationSettings.AppSettings.Item("ConnstringA")
-        iss.GetWebSystemInfo(gget)
+        iss.GetWebSystemInfo(applicationKeys)
 
     End Sub
     Public user_v_state As String
@@ -92,7 +92,7 @@ Public Class flashGlobal
         Dim stime As Date
         Dim ltime As Date = CDate(Application.Item("StartTime"))
         stime = Date.Now
-        Dim xx As System.TimeSpan = stime.Subtract(ltime)
+        Dim elapsed As System.TimeSpan = stime.Subtract(ltime)
         If Response.ContentType = "text/html" Then
             Response.Write("<table width=" & Chr(34) & "100%" & Chr(34) & " border=" & Chr(34) & "0" & Chr(34) & " align=" & Chr(34) & "center" & Chr(34) & " cellpadding=" & Chr(34) & "0" & Chr(34) & " cellspacing=" & Chr(34) & "0" & Chr(34) & "><tr><td align='center' width='100%'><font color='Silver'>DOTNET新闻系统1.1B0811ACCESS版   MELRANOR  </font></td></tr></table></body></html>")
         End If

@@ -56,14 +56,14 @@ Inherits System.Web.UI.Page
         add_user_level.Visible = True
         edit_user_level.Visible = False
 
-        Dim mm As String = Request.QueryString("message")
-        If Not mm = "" Then
+        Dim message As String = Request.QueryString("message")
+        If Not message = "" Then
             ' The message comes from the query string, so it is encoded before it is shown in the
             ' label.
-            addzhuanti_error_message.Text = Server.HtmlEncode(mm)
+            addzhuanti_error_message.Text = Server.HtmlEncode(message)
         End If
 
-        Dim m_youdaoClass As iArticleClass    'Class类，建立一个系统常规
+        Dim m_articleClass As iArticleClass    'Class类，建立一个系统常规
 
         Dim m_ssql As String
         m_ssql = "SELECT * FROM UserGroup"
@@ -94,11 +94,11 @@ Inherits System.Web.UI.Page
 
         DataGridPading1.SetPadingPageSize = 15
 
-        m_youdaoClass = HowToUsingMelranor.iArticleClass(System.Configuration.ConfigurationSettings.AppSettings("AssemblyFilePath"))
-        m_youdaoClass.SetDBConnstring = System.Configuration.ConfigurationSettings.AppSettings("ConnstringB")
-        m_youdaoClass.SetLogXmlDocument = System.Configuration.ConfigurationSettings.AppSettings("eventxml")
+        m_articleClass = HowToUsingMelranor.iArticleClass(System.Configuration.ConfigurationSettings.AppSettings("AssemblyFilePath"))
+        m_articleClass.SetDBConnstring = System.Configuration.ConfigurationSettings.AppSettings("ConnstringB")
+        m_articleClass.SetLogXmlDocument = System.Configuration.ConfigurationSettings.AppSettings("eventxml")
 
-        m_youdaoClass.Bulid_Pading(DataGridPading1, "UserGroup", m_ssql)
+        m_articleClass.Bulid_Pading(DataGridPading1, "UserGroup", m_ssql)
 
     End Sub
 

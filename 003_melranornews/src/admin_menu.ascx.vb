@@ -29,20 +29,20 @@ Public MustInherit Class admin_menu
         End If
 
         If Not IsPostBack Then
-            Dim myxz As String
-            Dim myti As String
+            Dim typeselecttype As String
+            Dim typeselectnclass As String
             Dim myarticleclass As melranor.article.twotipclass.iArticleClass = melranor.article.twotipclass.HowToUsingMelranor.iArticleClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
             myarticleclass.SetDBConnstring = ConfigurationSettings.AppSettings("ConnstringA")
             myarticleclass.SetLogXmlDocument = ConfigurationSettings.AppSettings("logxml")
-            myti = ""
-            myxz = ""
+            typeselectnclass = ""
+            typeselecttype = ""
             If Session("typeselect") <> "" Then
                 If InStr(Session("typeselect"), "typeid=") <> 0 Then
-                    myxz = Session("typeselect")
+                    typeselecttype = Session("typeselect")
                 ElseIf InStr(Session("typeselect"), "Nclassid=") <> 0 Or InStr(Session("typeselect"), "nclassid=") <> 0 Then
-                    myti = Session("typeselect")
+                    typeselectnclass = Session("typeselect")
                 End If
-                myarticleclass.AdminMenu(menunclass, myti, myxz)
+                myarticleclass.AdminMenu(menunclass, typeselectnclass, typeselecttype)
             Else
                 myarticleclass.Addarticle_Sort(menunclass, "class_type")
             End If

@@ -164,7 +164,7 @@ Public Class admin_sort_next
         edit_sort_name.Text = arr_xml
         ' The typeid is kept in this textbox across the postback, because Button_edittype_Click
         ' reads it from editid. An empty value makes CInt throw.
-        editid.Text = CInt(typeid)
+        editid.Text = typeid
         addzhuanti_error_message.Text = "目前您的操作：编辑二级栏目" & Server.HtmlEncode(arr_xml) & "的信息！"
 
     End Sub
@@ -187,7 +187,7 @@ Public Class admin_sort_next
         deltypename.Text = arr_xml
         ' Both delete buttons read the target id from deltypeid, so one of the grid's delete
         ' commands must run first. The article-delete message also uses deltypename.
-        deltypeid.Text = CInt(typeid)
+        deltypeid.Text = typeid
 
     End Sub
 
@@ -244,20 +244,20 @@ Public Class admin_sort_next
 
         Dim delsql As String, messages As String
         Dim delsql_select As String
-        Dim myinttype As Integer
+        Dim typeid As Integer
 
         ' deltypeid must hold a number, which is filled in by sort_delete. Otherwise CInt throws
         ' before any SQL runs.
-        myinttype = CInt(deltypeid.Text)
-        delsql_select = "select typeid from article where typeid=" & myinttype & ""
-        delsql = "delete from type where typeid=" & myinttype & ""
+        typeid = CInt(deltypeid.Text)
+        delsql_select = "select typeid from article where typeid=" & typeid & ""
+        delsql = "delete from type where typeid=" & typeid & ""
 
         Dim iSql_del As iArticleClass
         iSql_del = HowToUsingMelranor.iArticleClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
         iSql_del.SetDBConnstring = ConfigurationSettings.AppSettings("ConnstringA")
 
         If iSql_del.DeleteDBRecoder(delsql_select, delsql) = True Then
-            messages = "删除序号为" & myinttype & "的栏目成功！"
+            messages = "删除序号为" & typeid & "的栏目成功！"
             Dim sysclass As iSystemClass
             sysclass = HowToUsingMelranor.iSystemClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
             sysclass.SetLogXmlSchema = ConfigurationSettings.AppSettings("logxsd")
@@ -265,7 +265,7 @@ Public Class admin_sort_next
             sysclass.Log_Add_cache("删除栏目", Session("trueName"), messages, Request.UserHostAddress)
 
         Else
-            messages = "删除序号为" & myinttype & "的栏目失败，请重新删除！"
+            messages = "删除序号为" & typeid & "的栏目失败，请重新删除！"
         End If
 
         Response.Redirect(Request.Path & "?nclassid=" & Request.QueryString("nclassid") & "&nclass=" & Server.UrlEncode(Request.QueryString("nclass")) & "&message=" & Server.UrlEncode(messages))
@@ -275,17 +275,17 @@ Public Class admin_sort_next
     Private Sub Button_delarticle_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_delarticle.Click
 
         Dim delsql As String, messages As String
-        Dim myints As Integer
-        myints = CInt(deltypeid.Text)
+        Dim typeid As Integer
+        typeid = CInt(deltypeid.Text)
 
         ' This removes the category's articles but leaves the category itself in place.
-        delsql = "delete from article where typeid=" & myints & ""
+        delsql = "delete from article where typeid=" & typeid & ""
         Dim iSql_del As iArticleClass
         iSql_del = HowToUsingMelranor.iArticleClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
         iSql_del.SetDBConnstring = ConfigurationSettings.AppSettings("ConnstringA")
 
         If iSql_del.DeleteDBRecoder("", delsql) = True Then
-            messages = "删除序号为：" & myints & "，栏目名为：" & deltypename.Text & " 的栏目成功！"
+            messages = "删除序号为：" & typeid & "，栏目名为：" & deltypename.Text & " 的栏目成功！"
 
             Dim sysclass As iSystemClass
             sysclass = HowToUsingMelranor.iSystemClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
@@ -294,7 +294,7 @@ Public Class admin_sort_next
             sysclass.Log_Add_cache("删除栏目", Session("trueName"), messages, Request.UserHostAddress)
 
         Else
-            messages = "删除序号为：" & myints & "，栏目名为：" & deltypename.Text & " 的栏目失败，请重新删除！"
+            messages = "删除序号为：" & typeid & "，栏目名为：" & deltypename.Text & " 的栏目失败，请重新删除！"
         End If
 
         Response.Redirect(Request.Path & "?nclassid=" & Request.QueryString("nclassid") & "&nclass=" & Server.UrlEncode(Request.QueryString("nclass")) & "&message=" & Server.UrlEncode(messages))

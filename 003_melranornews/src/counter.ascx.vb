@@ -19,7 +19,7 @@ Public MustInherit Class counter
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim li As String = "<FONT color=#003366><FONT face=Wingdings>q</FONT></FONT>"
+        Dim bullet As String = "<FONT color=#003366><FONT face=Wingdings>q</FONT></FONT>"
         Dim ThisIpAddress As String
         Dim changeinfo As CounterInfo
         Dim changedate As iStringClass
@@ -30,19 +30,19 @@ Public MustInherit Class counter
         readclass = HowToUsingMelranor.iCounterClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
         readclass.SetDBConnstring = ConfigurationSettings.AppSettings("ConnstringA")
         changeinfo = readclass.GetWebCurrentCounter()
-        Label_counter.Text = li & "  今天是：<B>" & changedate.day2string(changeinfo.TodayDateTime) & "</B><br>" & _
-                            li & "  总访问人数：<B>" & changeinfo.TotalCount & "</B> 人<br>" & _
-                            li & "  今日访问人数：<B>" & changeinfo.TodayCount & "</B> 人<BR>" & _
-                            li & "  目前在线人数：<B>" & Application.Item("ONLINENUMBER") & "</B> 人<BR>" & _
-                            li & "  今日内部访问：<B>" & changeinfo.InsideTodayCount & "</B> 人<BR>" & _
-                            li & "  今日外部访问：<B>" & changeinfo.OutTodayCount & "</B> 人<BR>" & _
-                            li & "  昨日访问：<B>" & changeinfo.YesterdayCount & "</B> 人<BR>" & _
-                            li & "  本月访问人数：<B>" & changeinfo.ThisMonthCount & "</B> 人<BR>" & _
-                            li & "  上月访问：<B>" & changeinfo.LastMonthCount & "</B> 人<BR>" & _
-                            li & "  您的IP是：" & ThisIpAddress & "<BR>"
+        Label_counter.Text = bullet & "  今天是：<B>" & changedate.day2string(changeinfo.TodayDateTime) & "</B><br>" & _
+                            bullet & "  总访问人数：<B>" & changeinfo.TotalCount & "</B> 人<br>" & _
+                            bullet & "  今日访问人数：<B>" & changeinfo.TodayCount & "</B> 人<BR>" & _
+                            bullet & "  目前在线人数：<B>" & Application.Item("ONLINENUMBER") & "</B> 人<BR>" & _
+                            bullet & "  今日内部访问：<B>" & changeinfo.InsideTodayCount & "</B> 人<BR>" & _
+                            bullet & "  今日外部访问：<B>" & changeinfo.OutTodayCount & "</B> 人<BR>" & _
+                            bullet & "  昨日访问：<B>" & changeinfo.YesterdayCount & "</B> 人<BR>" & _
+                            bullet & "  本月访问人数：<B>" & changeinfo.ThisMonthCount & "</B> 人<BR>" & _
+                            bullet & "  上月访问：<B>" & changeinfo.LastMonthCount & "</B> 人<BR>" & _
+                            bullet & "  您的IP是：" & ThisIpAddress & "<BR>"
         changeIp = HowToUsingMelranor.iAddressClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
         changeIp.SetDBConnstring = ConfigurationSettings.AppSettings("ConnstringB")
-        Label_counter.Text &= li & "  您来自：" & changeIp.IpAddressChangeToTrueAddress(ThisIpAddress)
+        Label_counter.Text &= bullet & "  您来自：" & changeIp.IpAddressChangeToTrueAddress(ThisIpAddress)
     End Sub
 
 End Class

@@ -79,9 +79,9 @@ Public Class fenye
         End If
         key = Request.QueryString("key")
         If key <> "" Then
-            Dim changewrodstring As iStringClass
-            changewrodstring = HowToUsingMelranor.iStringClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
-            key = changewrodstring.changechr(key)
+            Dim changewordstring As iStringClass
+            changewordstring = HowToUsingMelranor.iStringClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
+            key = changewordstring.changechr(key)
         End If
         Dim searchtype As Integer = Request.QueryString("searchtype")
         Dim sqltext As String

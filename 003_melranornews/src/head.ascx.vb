@@ -22,11 +22,11 @@ Public MustInherit Class head
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         '在此处放置用户代码以初始化页面
         If Not IsPostBack Then
-            Dim aac As twotipclass.iArticleClass
-            aac = twotipclass.HowToUsingMelranor.iArticleClass(System.Configuration.ConfigurationSettings.AppSettings.Item("AssemblyFilePath"))
-            aac.SetDBConnstring = System.Configuration.ConfigurationSettings.AppSettings.Item("ConnstringA")
-            aac.SetLogXmlDocument = System.Configuration.ConfigurationSettings.AppSettings.Item("logxml")
-            aac.Addarticle_Sort(nclass, "class_type")
+            Dim articleclass As twotipclass.iArticleClass
+            articleclass = twotipclass.HowToUsingMelranor.iArticleClass(System.Configuration.ConfigurationSettings.AppSettings.Item("AssemblyFilePath"))
+            articleclass.SetDBConnstring = System.Configuration.ConfigurationSettings.AppSettings.Item("ConnstringA")
+            articleclass.SetLogXmlDocument = System.Configuration.ConfigurationSettings.AppSettings.Item("logxml")
+            articleclass.Addarticle_Sort(nclass, "class_type")
         End If
     End Sub
 

@@ -56,7 +56,7 @@ Public Class quote
             strResult = myobj.changechr(TextBox1.Text)
         End If
 
-        quotecontent.Value = "<table width=95% border=0 align=Center cellpadding=6 cellspacing=0 style=""border: 1px Groove #6595d6; TABLE-LAYOUT: fixed""><tr><td bgcolor=#e8f4ff style=""WORD-WRAP: break-word""><font style=""color: #990000;font-weight:bold"">以下是" & DropDownList1.SelectedValue.ToString & "代码引用：</font><pre>" & strResult & "</pre></td></tr></table>"
+        quotecontent.Value = "<table width=95% border=0 align=Center cellpadding=6 cellspacing=0 style=""border: 1px Groove #6595d6; TABLE-LAYOUT: fixed""><tr><td bgcolor=#e8f4ff style=""WORD-WRAP: break-word""><font style=""color: #990000;font-weight:bold"">以下是" & DropDownList1.SelectedValue & "代码引用：</font><pre>" & strResult & "</pre></td></tr></table>"
         changecode.Visible = False
         insercode.Visible = True
     End Sub

@@ -55,15 +55,14 @@ Public Class sendemail
         myMail.From = Application("webmastermail")
         myMail.To = TextBox_receive_email.Text
         myMail.Subject = Replace(Replace("你的朋友" + TextBox_send_name.Text + "给你推荐的文章：" + _temptitle, vbCr, ""), vbLf, "")
-        myMail.Body = TextBox_receive_name.Text + "你好！" + Chr(13) + Chr(10) + _
-                     Chr(13) + Chr(10) + "给你推荐一篇文章，请看看！ " + Chr(13) + Chr(10) + _
-                     "文章题目为：" + _temptitle + Chr(13) + Chr(10) + _
-                     "请从这个地址浏览：" + _tempurl + Chr(13) + Chr(10) + _
-                     Chr(13) + Chr(10) + Chr(13) + Chr(10) + _
-                     TextBox_content.Text + Chr(13) + Chr(10) + _
-                     Chr(13) + Chr(10) + "这封信来自你的朋友" + TextBox_send_name.Text + "。" + _
-                     Chr(13) + Chr(10) + Chr(13) + Chr(10) & Application("WebTitle") & "祝你快乐！"
-        'Chr(13) & Chr(10) 代表回车
+        myMail.Body = TextBox_receive_name.Text + "你好！" + vbCrLf + _
+                     vbCrLf + "给你推荐一篇文章，请看看！ " + vbCrLf + _
+                     "文章题目为：" + _temptitle + vbCrLf + _
+                     "请从这个地址浏览：" + _tempurl + vbCrLf + _
+                     vbCrLf + vbCrLf + _
+                     TextBox_content.Text + vbCrLf + _
+                     vbCrLf + "这封信来自你的朋友" + TextBox_send_name.Text + "。" + _
+                     vbCrLf + vbCrLf & Application("WebTitle") & "祝你快乐！"
         Dim attachment As New System.Web.Mail.MailAttachment(Server.MapPath("images\dxlog1.gif"))
         myMail.Attachments.Add(attachment)
 

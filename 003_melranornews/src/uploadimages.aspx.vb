@@ -56,7 +56,7 @@ Public Class upload
             error_message.Text = "错误！"
             Exit Sub
         End If
-        Dim h_tipA As iSystemClass
+        Dim sysclass As iSystemClass
         Dim uploadclass As iFileDoClass = HowToUsingMelranor.iFileDoClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
         Dim is_tip As Boolean = False
 
@@ -77,10 +77,10 @@ Public Class upload
         Panel_message.Visible = True
         error_message.Text = uploadclass.GetUploadFileMessage
         Image1.ImageUrl = ConfigurationSettings.AppSettings("UpLoadUrl") & uploadclass.GetUploadFileName
-        h_tipA = HowToUsingMelranor.iSystemClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
-        h_tipA.SetLogXmlDocument = ConfigurationSettings.AppSettings("eventxml")
-        h_tipA.SetLogXmlSchema = ConfigurationSettings.AppSettings("logxsd")
-        h_tipA.Log_Add_cache("上传文件", Request.Cookies("UserInfo").Values("UserName"), uploadclass.GetUploadFileName & "（大小：" & CStr(uploadclass.GetUploadsize / 1024) & "KB）", Request.UserHostAddress & "-" & Request.UserHostName)
+        sysclass = HowToUsingMelranor.iSystemClass(ConfigurationSettings.AppSettings("AssemblyFilePath"))
+        sysclass.SetLogXmlDocument = ConfigurationSettings.AppSettings("eventxml")
+        sysclass.SetLogXmlSchema = ConfigurationSettings.AppSettings("logxsd")
+        sysclass.Log_Add_cache("上传文件", Request.Cookies("UserInfo").Values("UserName"), uploadclass.GetUploadFileName & "（大小：" & CStr(uploadclass.GetUploadsize / 1024) & "KB）", Request.UserHostAddress & "-" & Request.UserHostName)
         uploadfileurl.Value = ConfigurationSettings.AppSettings("uploadurl") & uploadclass.GetUploadFileName
         Panel_selectfile.Visible = False
         Panel_uploadbutton.Visible = False

@@ -56,7 +56,7 @@ Public Class user_reg
         If Not IsValid Then Exit Sub
         Dim UsersUserName As String = Request.Form("UsersName") '得到Usersid
         Dim UsersPassWord As String = Request.Form("UsersPwd")
-        Dim UserQuesion As String = Request.Form("passwordquestion")
+        Dim UserQuestion As String = Request.Form("passwordquestion")
         Dim UserAnswer As String = Request.Form("questionanswer")
         Dim UsersClass As String = Request.Form("DropDownList_userognization") '得到Usersclass
         Dim UsersEmail As String = Request.Form("UsersEmail")
@@ -68,7 +68,7 @@ Public Class user_reg
 
         NormalUser.UserName = UsersUserName
         NormalUser.UserPassWord = UsersPassWord
-        NormalUser.Quesion = UserQuesion
+        NormalUser.Quesion = UserQuestion
         NormalUser.Answer = UserAnswer
         NormalUser.UserClass = UsersClass
         NormalUser.UserEmail = UsersEmail

@@ -37,9 +37,9 @@ Public Class zhuanti
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim tempurl As String = Request.QueryString("message")
-        If tempurl <> "" Then
-            addzhuanti_error_message.Text = Server.HtmlEncode(tempurl)
+        Dim message As String = Request.QueryString("message")
+        If message <> "" Then
+            addzhuanti_error_message.Text = Server.HtmlEncode(message)
         End If
         
         return_type.Text = "专题文章 "

@@ -80,24 +80,24 @@ Public Class admin_system
         End If
         ipstart.Text = Application("interipstar")
         ipend.Text = Application("interipend")
-        Dim tipas As String
+        Dim message As String
         ' Anyone can set this query value, so it is HTML-encoded before it is shown.
-        tipas = Request.QueryString("message")
-        If tipas <> "" Then
-            addzhuanti_error_message.Text = Server.HtmlEncode(tipas)
+        message = Request.QueryString("message")
+        If message <> "" Then
+            addzhuanti_error_message.Text = Server.HtmlEncode(message)
             Exit Sub
         End If
     End Sub
 
     Private Sub system_edit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles system_edit.Click
-        Dim iparry, interip, copyright, opentime, badword, SMTPServer, webmstermail, readme As String
-        Dim flagarry, lockip, uploadflag, EmailFlag, htmlurl, flag As Integer
+        Dim interipstar, interipend, copyright, opentime, badword, SMTPServer, webmastermail, readme As String
+        Dim lockip, uploadflag, EmailFlag, htmlurl As Integer
 
-        iparry = Trim(Request.Form("ipstart"))
-        interip = Request.Form("ipend")
+        interipstar = Trim(Request.Form("ipstart"))
+        interipend = Request.Form("ipend")
         copyright = Request.Form("copyright")
 
-        Dim message, sqlstring, websetting As String
+        Dim message, websetting As String
         Dim WebTitle, weburl As String
 
         WebTitle = Request.Form("WebTitle")
@@ -105,7 +105,7 @@ Public Class admin_system
         opentime = Trim(Request.Form("opentime"))
         badword = Trim(Request.Form("badword"))
         SMTPServer = Request.Form("SMTPServer")
-        webmstermail = Request.Form("webmastermail")
+        webmastermail = Request.Form("webmastermail")
         readme = Request.Form("addreadme")
         ' CType throws if a field is missing or not numeric, which stops the handler before any
         ' database write.
@@ -116,12 +116,12 @@ Public Class admin_system
         Dim iArticleClassapp As article.twotipclass.iArticleClass
         ' Text values have single quotes doubled to stay inside their SQL literals. Integer flags
         ' are appended as numbers. There is no WHERE clause, so every row of websystem is updated.
-        websetting = "UPDATE websystem set copyright='" & Replace(copyright, "'", "''") & "',WebTitle='" & Replace(WebTitle, "'", "''") & "',weburl='" & Replace(weburl, "'", "''") & "',opentime='" & Replace(opentime, "'", "''") & "',badword='" & Replace(badword, "'", "''") & "',SMTPServer='" & Replace(SMTPServer, "'", "''") & "',webmastermail='" & Replace(webmstermail, "'", "''") & "',addreadme='" & Replace(readme, "'", "''") & "',iflockip=" & lockip & ",uploadFlag=" & uploadflag & ",EmailFlag=" & EmailFlag & ",htmlurl=" & htmlurl & ",interipstar='" & Replace(iparry, "'", "''") & "',interipend='" & Replace(interip, "'", "''") & "'"
+        websetting = "UPDATE websystem set copyright='" & Replace(copyright, "'", "''") & "',WebTitle='" & Replace(WebTitle, "'", "''") & "',weburl='" & Replace(weburl, "'", "''") & "',opentime='" & Replace(opentime, "'", "''") & "',badword='" & Replace(badword, "'", "''") & "',SMTPServer='" & Replace(SMTPServer, "'", "''") & "',webmastermail='" & Replace(webmastermail, "'", "''") & "',addreadme='" & Replace(readme, "'", "''") & "',iflockip=" & lockip & ",uploadFlag=" & uploadflag & ",EmailFlag=" & EmailFlag & ",htmlurl=" & htmlurl & ",interipstar='" & Replace(interipstar, "'", "''") & "',interipend='" & Replace(interipend, "'", "''") & "'"
         iArticleClassapp = article.twotipclass.HowToUsingMelranor.iArticleClass(AppSettings("AssemblyFilePath"))
         iArticleClassapp.SetDBConnstring = AppSettings("ConnstringA")
-        Dim blogsuc As Boolean
-        blogsuc = iArticleClassapp.OneSelect_doDBRecoder(websetting)
-        If blogsuc = True Then
+        Dim saved As Boolean
+        saved = iArticleClassapp.OneSelect_doDBRecoder(websetting)
+        If saved = True Then
             message = "更新系统设置成功！"
             Dim iSystemClass As article.twotipclass.iSystemClass
             iSystemClass = article.twotipclass.HowToUsingMelranor.iSystemClass(AppSettings("AssemblyFilePath"))
@@ -137,7 +137,7 @@ Public Class admin_system
 
         ' The application values change only with a saved update. They hold the raw form strings,
         ' while the database gets the converted integers.
-        If blogsuc = True Then
+        If saved = True Then
             Application("copyright") = Request.Form("copyright")
             Application("WebTitle") = Request.Form("WebTitle")
             Application("addreadme") = Request.Form("addreadme")
