@@ -808,18 +808,18 @@ namespace melranor.article.Components
 						tabCellTemp=new TableCell();
 						tabCellTemp.Height = Unit.Pixel(20);
 
-						HtmlAnchor _tophyperaa = new HtmlAnchor();
-						_tophyperaa.InnerText = tempstringclass.GetWordTrueLength(TopDataTable.Rows[i]["title"].ToString(),_topwordlenth);
-						_tophyperaa.Target = "_blank";
-						_tophyperaa.Title = TopDataTable.Rows[i]["title"].ToString();
-						_tophyperaa.HRef = _toptitleurl + "?" + _toptitleurlquerystring + "=" + TopDataTable.Rows[i][_toptitleurlquerystring].ToString();
+						HtmlAnchor _tophyperleft = new HtmlAnchor();
+						_tophyperleft.InnerText = tempstringclass.GetWordTrueLength(TopDataTable.Rows[i]["title"].ToString(),_topwordlenth);
+						_tophyperleft.Target = "_blank";
+						_tophyperleft.Title = TopDataTable.Rows[i]["title"].ToString();
+						_tophyperleft.HRef = _toptitleurl + "?" + _toptitleurlquerystring + "=" + TopDataTable.Rows[i][_toptitleurlquerystring].ToString();
 						
-						Label _imagelabela = new Label();
-						_imagelabela.Text = _topimagemark;
+						Label _imagelabelleft = new Label();
+						_imagelabelleft.Text = _topimagemark;
 
 						//加入列
-						tabCellTemp.Controls.Add(_imagelabela);
-						tabCellTemp.Controls.Add(_tophyperaa);
+						tabCellTemp.Controls.Add(_imagelabelleft);
+						tabCellTemp.Controls.Add(_tophyperleft);
 						tabRowTemp.Controls.Add(tabCellTemp);
 					}
 					i++;
@@ -828,18 +828,18 @@ namespace melranor.article.Components
 						tabCellTemp=new TableCell();
 						tabCellTemp.Height = Unit.Pixel(20);
 
-						HtmlAnchor _tophyperbb = new HtmlAnchor();
-						_tophyperbb.InnerText = tempstringclass.GetWordTrueLength(TopDataTable.Rows[i]["title"].ToString(),_topwordlenth);
-						_tophyperbb.Target = "_blank";
-						_tophyperbb.Title = TopDataTable.Rows[i]["title"].ToString();
-						_tophyperbb.HRef = _toptitleurl + "?" + _toptitleurlquerystring + "=" + TopDataTable.Rows[i][_toptitleurlquerystring].ToString();
+						HtmlAnchor _tophyperright = new HtmlAnchor();
+						_tophyperright.InnerText = tempstringclass.GetWordTrueLength(TopDataTable.Rows[i]["title"].ToString(),_topwordlenth);
+						_tophyperright.Target = "_blank";
+						_tophyperright.Title = TopDataTable.Rows[i]["title"].ToString();
+						_tophyperright.HRef = _toptitleurl + "?" + _toptitleurlquerystring + "=" + TopDataTable.Rows[i][_toptitleurlquerystring].ToString();
 
-						Label _imagelabelb = new Label();
-						_imagelabelb.Text = _topimagemark;
+						Label _imagelabelright = new Label();
+						_imagelabelright.Text = _topimagemark;
 
 						//加入列
-						tabCellTemp.Controls.Add(_imagelabelb);
-						tabCellTemp.Controls.Add(_tophyperbb);
+						tabCellTemp.Controls.Add(_imagelabelright);
+						tabCellTemp.Controls.Add(_tophyperright);
 						tabRowTemp.Controls.Add(tabCellTemp);
 					}
 					_Tablelist.Controls.Add(tabRowTemp);

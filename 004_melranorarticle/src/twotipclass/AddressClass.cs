@@ -39,10 +39,10 @@ namespace melranor.article.twotipclass
 		/// </summary>
 		public string IpAddressChangeToTrueAddress(string _useripaddress)
 		{
-			string _anawerAddress="";
+			string _answerAddress="";
 			string[] _splitstring_1 = _useripaddress.Split(new Char[]{'.'});
 			if(_splitstring_1.Length!=4) //如果_splitstring_1的长度不等于4，返回空。
-				return _anawerAddress;
+				return _answerAddress;
 			if(CheckCharIsNumber(_splitstring_1[0])&&CheckCharIsNumber(_splitstring_1[1])&&CheckCharIsNumber(_splitstring_1[2])&&CheckCharIsNumber(_splitstring_1[3]))
 			{
 				//检测使用局域网是
@@ -53,11 +53,11 @@ namespace melranor.article.twotipclass
 				if(_splitstring_1[0]=="192"&&_splitstring_1[1]=="168")
 					_useripaddress="192.168.0.1";
 				if(_useripaddress=="192.168.0.1")
-					_anawerAddress="私有网络内部地址";
+					_answerAddress="私有网络内部地址";
 				else
-					_anawerAddress=FromIpNumToAddress(ChangeIpAdressToInt64(_useripaddress));
+					_answerAddress=FromIpNumToAddress(ChangeIpAdressToInt64(_useripaddress));
 			}
-			return _anawerAddress;
+			return _answerAddress;
 		}
 
 	}

@@ -61,7 +61,7 @@ namespace melranor.article.twotipclass
 		    ArticleListView articleshow=GetArticle_From_NewsId(_newsid,_action);			
 			if(articleshow.ArticleBool)
 			{
-			articleshow.ArticleContent=_tempasds.SqlChangeString(articleshow.ArticleContent);
+			articleshow.ArticleContent=_stringclass.SqlChangeString(articleshow.ArticleContent);
 			if(!F_updata_Article_Hits(_newsid))
 			{
 			articleshow.ArticleContent=articleshow.ArticleContent + "<blockquote>阅读次数更新不成功！</blockquote>";
@@ -84,10 +84,10 @@ namespace melranor.article.twotipclass
 			bool returnbool = false;            
 			_addarticleinfo.ArticleNclassId=Convert.ToInt32(F_select_filed_from_Type(_addarticleinfo.ArticleTypeId,"nclassid"));
 			_addarticleinfo.ArticleTypeName=F_select_filed_from_Type(_addarticleinfo.ArticleTypeId,"type");
-			_addarticleinfo.ArticleContent=_tempasds.StringChangeSql(_addarticleinfo.ArticleContent);
-			_addarticleinfo.ArticleTitle=SqlText(_tempasds.changechr(_addarticleinfo.ArticleTitle));
-			_addarticleinfo.ArticleAboutKey=SqlText(_tempasds.changechr(_addarticleinfo.ArticleAboutKey));
-			_addarticleinfo.ArticleAuthor=SqlText(_tempasds.changechr(_addarticleinfo.ArticleAuthor));
+			_addarticleinfo.ArticleContent=_stringclass.StringChangeSql(_addarticleinfo.ArticleContent);
+			_addarticleinfo.ArticleTitle=SqlText(_stringclass.changechr(_addarticleinfo.ArticleTitle));
+			_addarticleinfo.ArticleAboutKey=SqlText(_stringclass.changechr(_addarticleinfo.ArticleAboutKey));
+			_addarticleinfo.ArticleAuthor=SqlText(_stringclass.changechr(_addarticleinfo.ArticleAuthor));
 			if(_doaction==DoArticleType.AddNews)
 			{
 				if (_action) 
@@ -99,7 +99,7 @@ namespace melranor.article.twotipclass
 					_addarticleinfo.ArticleShengHe=1;
 					_addarticleinfo.ArticleTuiJian=0;
 				}
-				_addarticleinfo.ArticleDateAndTime=_tempasds.day2string();
+				_addarticleinfo.ArticleDateAndTime=_stringclass.day2string();
 				string addfieldname="Insert into article (title,content,typeid,nclassid,typename,zhuantiid,author,tjnews,Nfrom,shenghe,about,addauthor,picurl,picchk,dateandtime) values ('"+ _addarticleinfo.ArticleTitle+"','"+_addarticleinfo.ArticleContent+"',"+_addarticleinfo.ArticleTypeId+","+_addarticleinfo.ArticleNclassId+",'"+SqlText(_addarticleinfo.ArticleTypeName)+"',"+_addarticleinfo.ArticleZhuanTiId+",'"+_addarticleinfo.ArticleAuthor+"',"+_addarticleinfo.ArticleTuiJian+",'"+SqlText(_addarticleinfo.ArticleNfrom)+"',"+_addarticleinfo.ArticleShengHe+",'"+_addarticleinfo.ArticleAboutKey+"','"+SqlText(_addarticleinfo.ArticleAddAuthor)+"','"+SqlText(_addarticleinfo.ArticlePicUrl)+"',"+_addarticleinfo.ArticlePicChk+",'"+_addarticleinfo.ArticleDateAndTime+"')";
 				returnbool= AddArticle(addfieldname,DoArticleType.AddNews);
 			}

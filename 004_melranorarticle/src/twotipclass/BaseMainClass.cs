@@ -161,6 +161,6 @@ namespace melranor.article.twotipclass
 		/// <summary>
 		/// 常规处理
 		/// </summary>
-		internal StringClass _tempasds = new StringClass();
+		internal StringClass _stringclass = new StringClass();
 	}
 }

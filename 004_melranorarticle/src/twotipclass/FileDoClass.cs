@@ -418,9 +418,9 @@ namespace melranor.article.twotipclass
                     PointF _topleft= new PointF(0,_height-_sealImgHeight);
                     PointF _topright =new PointF(0+_sealImgWidth,_height-_sealImgHeight);
                     PointF _bottomLeft=new PointF(0,_height);
-                    PointF[] qq ={_topleft,_topright,_bottomLeft};
+                    PointF[] _sealpoints ={_topleft,_topright,_bottomLeft};
 
-                    _graphics.DrawImage(_imageSeal,qq);// 绘制图片
+                    _graphics.DrawImage(_imageSeal,_sealpoints);// 绘制图片
                     _imageSeal.Dispose();
                 }
                 try

@@ -325,12 +325,12 @@ namespace melranor.article.twotipclass
         public  string TransFormLanguageText(string _tempstringinput,LanguageType _language,ProgramCodeInfo returnstring)
         {
             string _return_string="";
-            string _temp_Normal_COLOES="<font color="+System.Drawing.ColorTranslator.ToHtml(_setnormaltextcolor)+">";
-            string _temp_Properties_COLOES="<font color="+System.Drawing.ColorTranslator.ToHtml(_setpropertytextcolor)+">";
-            string _temp_KeyWord_COLOES="<font color="+System.Drawing.ColorTranslator.ToHtml(_setkeytextcolor)+">";
-            string _temp_Comment_COLOES="<font color="+System.Drawing.ColorTranslator.ToHtml(_setcommenttextcolor)+">";
-            string _temp_Value_COLOES="<font color="+System.Drawing.ColorTranslator.ToHtml(_setvaluetextcolor)+">";
-            string _temp_end_COLOES="</font>";
+            string _temp_Normal_COLOR="<font color="+System.Drawing.ColorTranslator.ToHtml(_setnormaltextcolor)+">";
+            string _temp_Properties_COLOR="<font color="+System.Drawing.ColorTranslator.ToHtml(_setpropertytextcolor)+">";
+            string _temp_KeyWord_COLOR="<font color="+System.Drawing.ColorTranslator.ToHtml(_setkeytextcolor)+">";
+            string _temp_Comment_COLOR="<font color="+System.Drawing.ColorTranslator.ToHtml(_setcommenttextcolor)+">";
+            string _temp_Value_COLOR="<font color="+System.Drawing.ColorTranslator.ToHtml(_setvaluetextcolor)+">";
+            string _temp_end_COLOR="</font>";
             if(_tempstringinput==null||_tempstringinput=="")
             {
                 _return_string="";
@@ -342,22 +342,22 @@ namespace melranor.article.twotipclass
             if(returnstring.LanguageKeyWord!="")
             {
                 System.Text.RegularExpressions.Regex _regular_keyword=new System.Text.RegularExpressions.Regex(_keyword);
-                _tempstringinput=_regular_keyword.Replace(_tempstringinput,_temp_KeyWord_COLOES+"${keyword}"+_temp_end_COLOES);
+                _tempstringinput=_regular_keyword.Replace(_tempstringinput,_temp_KeyWord_COLOR+"${keyword}"+_temp_end_COLOR);
             }
             if(returnstring.LanguagePropertiesWord!="")
             {
                 System.Text.RegularExpressions.Regex _regular_properties=new System.Text.RegularExpressions.Regex(_propertieswords);
-                _tempstringinput=_regular_properties.Replace(_tempstringinput,_temp_Properties_COLOES+"${propertieswords}"+_temp_end_COLOES);
+                _tempstringinput=_regular_properties.Replace(_tempstringinput,_temp_Properties_COLOR+"${propertieswords}"+_temp_end_COLOR);
             }
                 System.Text.RegularExpressions.Regex _regular_string=new System.Text.RegularExpressions.Regex(_stringvalue);
-                _tempstringinput=_regular_string.Replace(_tempstringinput,_temp_Value_COLOES+"${stringsvalue}"+_temp_end_COLOES);
+                _tempstringinput=_regular_string.Replace(_tempstringinput,_temp_Value_COLOR+"${stringsvalue}"+_temp_end_COLOR);
 
             if(returnstring.LanguageContent!="")
             {
                 System.Text.RegularExpressions.Regex _regular_comment=new System.Text.RegularExpressions.Regex(_stringcomment);
-                _tempstringinput=_regular_comment.Replace(_tempstringinput,_temp_Comment_COLOES+"${comment}"+_temp_end_COLOES);
+                _tempstringinput=_regular_comment.Replace(_tempstringinput,_temp_Comment_COLOR+"${comment}"+_temp_end_COLOR);
             }
-            _return_string=_temp_Normal_COLOES+_tempstringinput+_temp_end_COLOES;
+            _return_string=_temp_Normal_COLOR+_tempstringinput+_temp_end_COLOR;
             return _return_string;
         }
 

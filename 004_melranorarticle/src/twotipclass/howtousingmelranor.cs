@@ -14,18 +14,18 @@ namespace melranor.article.twotipclass
 		/// <param name="_AssemblyFilePath">dll文件的物理路径</param>
 		public static iAddressClass iAddressClass(string _AssemblyFilePath)
 		{
-			const string _temp_string_assemblytyoename = "melranor.article.twotipclass.AddressClass";
+			const string _temp_string_assemblytypename = "melranor.article.twotipclass.AddressClass";
 			string _temp_Assembly_File_Path = _AssemblyFilePath + "solmetia.dll";
-			object _temp_get_reflection_type = new object();
+			ConstructorInfo _temp_constructor;
 			try
 			{
-				_temp_get_reflection_type = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytyoename).GetConstructor(new Type[]{});
+				_temp_constructor = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytypename).GetConstructor(new Type[]{});
 			}
 			catch (System.Exception)
 			{
 				return null;
 			}
-			return (iAddressClass)((ConstructorInfo)_temp_get_reflection_type).Invoke(null);
+			return (iAddressClass)_temp_constructor.Invoke(null);
 		}
 		/// <summary>
 		/// 定义的需要使用的CounterClass类路径
@@ -33,18 +33,18 @@ namespace melranor.article.twotipclass
 		/// <param name="_AssemblyFilePath">dll文件的物理路径</param>
 		public static iCounterClass iCounterClass(string _AssemblyFilePath)
 		{
-			const string _temp_string_assemblytyoename = "melranor.article.twotipclass.CounterClass";
+			const string _temp_string_assemblytypename = "melranor.article.twotipclass.CounterClass";
 			string _temp_Assembly_File_Path = _AssemblyFilePath + "solmetia.dll";
-			object _temp_get_reflection_type = new object();
+			ConstructorInfo _temp_constructor;
 			try
 			{
-				_temp_get_reflection_type = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytyoename).GetConstructor(new Type[]{});
+				_temp_constructor = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytypename).GetConstructor(new Type[]{});
 			}
 			catch (System.Exception)
 			{
 				return null;
 			}
-			return (iCounterClass)((ConstructorInfo)_temp_get_reflection_type).Invoke(null);
+			return (iCounterClass)_temp_constructor.Invoke(null);
 		}
 		/// <summary>
 		/// 定义的需要使用的FileDoClass类路径
@@ -52,18 +52,18 @@ namespace melranor.article.twotipclass
 		/// <param name="_AssemblyFilePath">dll文件的物理路径</param>
 		public static iFileDoClass iFileDoClass(string _AssemblyFilePath)
 		{
-			const string _temp_string_assemblytyoename = "melranor.article.twotipclass.FileDoClass";
+			const string _temp_string_assemblytypename = "melranor.article.twotipclass.FileDoClass";
 			string _temp_Assembly_File_Path = _AssemblyFilePath + "solmetia.dll";
-			object _temp_get_reflection_type = new object();
+			ConstructorInfo _temp_constructor;
 			try
 			{
-				_temp_get_reflection_type = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytyoename).GetConstructor(new Type[]{});
+				_temp_constructor = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytypename).GetConstructor(new Type[]{});
 			}
 			catch (System.Exception)
 			{
 				return null;
 			}
-			return (iFileDoClass)((ConstructorInfo)_temp_get_reflection_type).Invoke(null);
+			return (iFileDoClass)_temp_constructor.Invoke(null);
 		}
 		/// <summary>
 		/// 定义的需要使用的StringClass类路径
@@ -71,18 +71,18 @@ namespace melranor.article.twotipclass
 		/// <param name="_AssemblyFilePath">dll文件的物理路径</param>
 		public static iStringClass iStringClass(string _AssemblyFilePath)
 		{
-			const string _temp_string_assemblytyoename = "melranor.article.twotipclass.StringClass";
+			const string _temp_string_assemblytypename = "melranor.article.twotipclass.StringClass";
 			string _temp_Assembly_File_Path = _AssemblyFilePath + "solmetia.dll";
-			object _temp_get_reflection_type = new object();
+			ConstructorInfo _temp_constructor;
 			try
 			{
-				_temp_get_reflection_type = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytyoename).GetConstructor(new Type[]{});
+				_temp_constructor = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytypename).GetConstructor(new Type[]{});
 			}
 			catch (System.Exception)
 			{
 				return null;
 			}
-			return (iStringClass)((ConstructorInfo)_temp_get_reflection_type).Invoke(null);
+			return (iStringClass)_temp_constructor.Invoke(null);
 		}
 		/// <summary>
 		/// 定义的需要使用的SystemClass类路径
@@ -90,18 +90,18 @@ namespace melranor.article.twotipclass
 		/// <param name="_AssemblyFilePath">dll文件的物理路径</param>
 		public static iSystemClass iSystemClass(string _AssemblyFilePath)
 		{
-			const string _temp_string_assemblytyoename = "melranor.article.twotipclass.SystemClass";
+			const string _temp_string_assemblytypename = "melranor.article.twotipclass.SystemClass";
 			string _temp_Assembly_File_Path = _AssemblyFilePath + "solmetia.dll";
-			object _temp_get_reflection_type = new object();
+			ConstructorInfo _temp_constructor;
 			try
 			{
-				_temp_get_reflection_type = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytyoename).GetConstructor(new Type[]{});
+				_temp_constructor = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytypename).GetConstructor(new Type[]{});
 			}
 			catch (System.Exception)
 			{
 				return null;
 			}
-			return (iSystemClass)((ConstructorInfo)_temp_get_reflection_type).Invoke(null);
+			return (iSystemClass)_temp_constructor.Invoke(null);
 		}
 		/// <summary>
 		/// 定义的需要使用的XmlCodeClass类路径
@@ -109,18 +109,18 @@ namespace melranor.article.twotipclass
 		/// <param name="_AssemblyFilePath">dll文件的物理路径</param>
 		public static iXmlCodeClass iXmlCodeClass(string _AssemblyFilePath)
 		{
-			const string _temp_string_assemblytyoename = "melranor.article.twotipclass.XmlCodeClass";
+			const string _temp_string_assemblytypename = "melranor.article.twotipclass.XmlCodeClass";
 			string _temp_Assembly_File_Path = _AssemblyFilePath + "solmetia.dll";
-			object _temp_get_reflection_type = new object();
+			ConstructorInfo _temp_constructor;
 			try
 			{
-				_temp_get_reflection_type = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytyoename).GetConstructor(new Type[]{});
+				_temp_constructor = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytypename).GetConstructor(new Type[]{});
 			}
 			catch (System.Exception)
 			{
 				return null;
 			}
-			return (iXmlCodeClass)((ConstructorInfo)_temp_get_reflection_type).Invoke(null);
+			return (iXmlCodeClass)_temp_constructor.Invoke(null);
 		}
 		/// <summary>
 		/// 定义的需要使用的UserClass类路径
@@ -128,18 +128,18 @@ namespace melranor.article.twotipclass
 		/// <param name="_AssemblyFilePath">dll文件的物理路径</param>
 		public static iUserClass iUserClass(string _AssemblyFilePath)
 		{
-			const string _temp_string_assemblytyoename = "melranor.article.twotipclass.UserClass";
+			const string _temp_string_assemblytypename = "melranor.article.twotipclass.UserClass";
 			string _temp_Assembly_File_Path = _AssemblyFilePath + "solmetia.dll";
-			object _temp_get_reflection_type = new object();
+			ConstructorInfo _temp_constructor;
 			try
 			{
-				_temp_get_reflection_type = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytyoename).GetConstructor(new Type[]{});
+				_temp_constructor = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytypename).GetConstructor(new Type[]{});
 			}
 			catch (System.Exception)
 			{
 				return null;
 			}
-			return (iUserClass)((ConstructorInfo)_temp_get_reflection_type).Invoke(null);
+			return (iUserClass)_temp_constructor.Invoke(null);
 		}
 		/// <summary>
 		/// 定义的需要使用的ArticleClass类路径
@@ -147,18 +147,18 @@ namespace melranor.article.twotipclass
 		/// <param name="_AssemblyFilePath">dll文件的物理路径</param>
 		public static iArticleClass iArticleClass(string _AssemblyFilePath)
 		{
-			const string _temp_string_assemblytyoename = "melranor.article.twotipclass.ArticleClass";
+			const string _temp_string_assemblytypename = "melranor.article.twotipclass.ArticleClass";
 			string _temp_Assembly_File_Path = _AssemblyFilePath + "solmetia.dll";
-			object _temp_get_reflection_type = new object();
+			ConstructorInfo _temp_constructor;
 			try
 			{
-				_temp_get_reflection_type = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytyoename).GetConstructor(new Type[]{});
+				_temp_constructor = Assembly.LoadFrom(_temp_Assembly_File_Path).GetType(_temp_string_assemblytypename).GetConstructor(new Type[]{});
 			}
 			catch (System.Exception)
 			{
 				return null;
 			}
-			return (iArticleClass)((ConstructorInfo)_temp_get_reflection_type).Invoke(null);
+			return (iArticleClass)_temp_constructor.Invoke(null);
 		}
 		/// <summary>
 		/// 把HowToUsingMelranor类作为静态类使用

@@ -125,11 +125,11 @@ namespace melranor.article.twotipclass
 			var _is_string = new StringClass();
 			string _trueusername = _is_string.changechr(userreg.UserName);
 			string _truepassword = _is_string.md5_screat_string(userreg.UserPassWord);
-			string _truequesin = userreg.Quesion;
+			string _truequestion = userreg.Quesion;
 			string _trueanswer = _is_string.md5_screat_string(userreg.Answer);
 			string _trueemail = userreg.UserEmail;
 			string _trueuserclass = userreg.UserClass;
-			_check_is_ok = UserRegReturn(_trueusername,_truepassword,_truequesin,_trueanswer,_trueemail,_trueuserclass,_intusergrouplevel);
+			_check_is_ok = UserRegReturn(_trueusername,_truepassword,_truequestion,_trueanswer,_trueemail,_trueuserclass,_intusergrouplevel);
 			return _check_is_ok;
 		}
 		///<summary>

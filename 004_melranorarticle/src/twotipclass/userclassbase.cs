@@ -135,11 +135,11 @@ namespace melranor.article.twotipclass
 		///</summary>
 		///<param name="_UserName">用户名</param>
 		///<param name="_UserPassWord">密码</param>
-		///<param name="_Quesion">提问</param>
+		///<param name="_Question">提问</param>
 		///<param name="_Answer">回答</param>
 		//<param name="_UserEmail">电邮</param>
 		//<param name="_UserClass">用户类别</param>
-		public bool UserRegReturn(string _UserName,string _UserPassWord,string _Quesion,string _Answer,string _UserEmail,string _UserClass,bool _intusergrouplevel)
+		public bool UserRegReturn(string _UserName,string _UserPassWord,string _Question,string _Answer,string _UserEmail,string _UserClass,bool _intusergrouplevel)
 		{
 			bool _check_is_ok =false;
 			string _user_host_IP = HttpContext.Current.Request.UserHostAddress;
@@ -148,7 +148,7 @@ namespace melranor.article.twotipclass
 			string _sql_select_user="", _sql_insert_user="";
 			_UserName = SqlString(_UserName);
 			_UserPassWord = SqlString(_UserPassWord);
-			_Quesion = SqlString(_Quesion);
+			_Question = SqlString(_Question);
 			_Answer = SqlString(_Answer);
 			_UserEmail = SqlString(_UserEmail);
 			_UserClass = SqlString(_UserClass);
@@ -158,11 +158,11 @@ namespace melranor.article.twotipclass
 			#region 2. 拼接SQL建立用户T-SQL语句
 			if (_intusergrouplevel)
 			{
-				_sql_insert_user = "Insert into UserDB (UserName,UserPassword,UserClass,Quesion,Answer,UserEmail,LockUser,UserGroupID,UserGroup,UserRegIP,UserLastIP,AddDate,LastLogin) values ('"+_UserName+"','"+_UserPassWord+"','"+_UserClass+"','"+_Quesion+"','"+_Answer+"','"+_UserEmail+"',0,5,'校内一般用户','"+_user_host_IP+"','"+_user_host_IP+"','"+_true_Last_Login_Time+"','"+_true_Last_Login_Time+"')";
+				_sql_insert_user = "Insert into UserDB (UserName,UserPassword,UserClass,Quesion,Answer,UserEmail,LockUser,UserGroupID,UserGroup,UserRegIP,UserLastIP,AddDate,LastLogin) values ('"+_UserName+"','"+_UserPassWord+"','"+_UserClass+"','"+_Question+"','"+_Answer+"','"+_UserEmail+"',0,5,'校内一般用户','"+_user_host_IP+"','"+_user_host_IP+"','"+_true_Last_Login_Time+"','"+_true_Last_Login_Time+"')";
 			}
 			else
 			{
-				_sql_insert_user = "Insert into UserDB (UserName,UserPassword,UserClass,Quesion,Answer,UserEmail,LockUser,UserGroupID,UserGroup,UserRegIP,UserLastIP,AddDate,LastLogin) values ('"+_UserName+"','"+_UserPassWord+"','"+_UserClass+"','"+_Quesion+"','"+_Answer+"','"+_UserEmail+"',0,1,'普通用户','"+_user_host_IP+"','"+_user_host_IP+"','"+_true_Last_Login_Time+"','"+_true_Last_Login_Time+"')";
+				_sql_insert_user = "Insert into UserDB (UserName,UserPassword,UserClass,Quesion,Answer,UserEmail,LockUser,UserGroupID,UserGroup,UserRegIP,UserLastIP,AddDate,LastLogin) values ('"+_UserName+"','"+_UserPassWord+"','"+_UserClass+"','"+_Question+"','"+_Answer+"','"+_UserEmail+"',0,1,'普通用户','"+_user_host_IP+"','"+_user_host_IP+"','"+_true_Last_Login_Time+"','"+_true_Last_Login_Time+"')";
 			}
 			#endregion 2. 拼接SQL建立用户T-SQL语句
 			#region 3. 检测操作 

@@ -12,7 +12,6 @@ namespace melranor.article.twotipclass
 		public CounterInfo GetWebCurrentCounter()
 		{
 			CounterInfo TCounterInfo;
-			TCounterInfo=new CounterInfo();
 			
 			string strSql;
 			strSql="Select * From counters";
@@ -60,12 +59,12 @@ namespace melranor.article.twotipclass
 			CounterInfo TCounterInfo= this.GetWebCurrentCounter();
 			
 			string strSql="";
-			string strSq="";
+			string strSqlAdd="";
 			OleDbConnection thisConnection=new OleDbConnection(this._dbconnstring);
 			bool Toperateflag, Yoperateflag;
 
 			//更新新一天的信息计数
-			if (Convert.ToString(TCounterInfo.TodayDateTime.Month) != Convert.ToString(DateTime.Today.Month))
+			if (TCounterInfo.TodayDateTime.Month != DateTime.Today.Month)
 			{
 				strSql="UPDATE counters set datee ='"+DateTime.Today+"',yesterday =" 
 					+TCounterInfo.TodayCount+", bmonth="+TCounterInfo.ThisMonthCount
@@ -88,7 +87,7 @@ namespace melranor.article.twotipclass
 			{
 				// Only the day changed within the same month; yesterday takes today's count and
 				// today restarts at 1.
-				if (Convert.ToString(TCounterInfo.TodayDateTime.Day) != Convert.ToString(DateTime.Today.Day))
+				if (TCounterInfo.TodayDateTime.Day != DateTime.Today.Day)
 				{
 					strSql="UPDATE counters set datee ='"+DateTime.Today+"',yesterday =" 
 						+TCounterInfo.TodayCount+",out_today = 0,inside_today=0,TODAY=0 where id=1 and datee<>'"+DateTime.Today+"'"; 
@@ -111,7 +110,7 @@ namespace melranor.article.twotipclass
 			// monthly counts rise either way.
 			if(iptonum==true)
 			{
-				strSq ="UPDATE counters set TOTAL =TOTAL+1,TODAY =TODAY+1, MONTHe =MONTHe+1,inside_today =inside_today+1 where id=1";
+				strSqlAdd ="UPDATE counters set TOTAL =TOTAL+1,TODAY =TODAY+1, MONTHe =MONTHe+1,inside_today =inside_today+1 where id=1";
 				TCounterInfo.TotalCount=TCounterInfo.TotalCount+1;
 				TCounterInfo.TodayCount=TCounterInfo.TodayCount+1;
 				TCounterInfo.InsideTodayCount=TCounterInfo.InsideTodayCount+1;
@@ -119,7 +118,7 @@ namespace melranor.article.twotipclass
 			}
 			else
 			{
-				strSq ="UPDATE counters set TOTAL =TOTAL+1,TODAY =TODAY+1, MONTHe =MONTHe+1,out_today =out_today+1 where id=1";
+				strSqlAdd ="UPDATE counters set TOTAL =TOTAL+1,TODAY =TODAY+1, MONTHe =MONTHe+1,out_today =out_today+1 where id=1";
 				TCounterInfo.TotalCount=TCounterInfo.TotalCount+1;
 				TCounterInfo.TodayCount=TCounterInfo.TodayCount+1;
 				TCounterInfo.OutTodayCount=TCounterInfo.OutTodayCount+1;
@@ -128,7 +127,7 @@ namespace melranor.article.twotipclass
 			
 			thisConnection.Open();
 			// A failed update writes a message into the page response instead of throwing.
-			if(!this.UpDataDo(strSq,thisConnection))
+			if(!this.UpDataDo(strSqlAdd,thisConnection))
 			{
 				HttpContext.Current.Response.Write("计数器增加操作失败！");
 			}
